@@ -169,7 +169,8 @@ Public Class AccuracyWindows
     'Accuracy Calculation for each sound
     Public Sub CalculateAccuracy(DSet As DataSet, ByRef ACC As Decimal, SearchString As String)
         ' A response of "X" is skipped entirely, so it neither scores nor counts toward the
-        ' divisor. Any other response must parse as a decimal.
+        ' divisor. A re-presented trial's compound response, such as "0;1", counts as the program's
+        ' accuracy counts it (DetermineIfCompoundResponse); any other response must parse as a decimal.
         Dim Col_Count As Integer = 0
         Dim N As Integer = DSet.Tables(0).Rows.Count
         Dim Score As Decimal
@@ -180,6 +181,7 @@ Public Class AccuracyWindows
             If DSet.Tables(0).Rows(Row).Item("Category") = SearchString Then
 
                 If Response <> "X" Then
+                    My.Application.DetermineIfCompoundResponse(Response)
                     Score += CDec(Response)
                     Col_Count += 1
                 End If
@@ -209,6 +211,7 @@ Public Class AccuracyWindows
             If DSet.Tables(0).Rows(Row).Item("Category") = SearchString1 Or DSet.Tables(0).Rows(Row).Item("Category") = SearchString2 Then
 
                 If Response <> "X" Then
+                    My.Application.DetermineIfCompoundResponse(Response)
                     Score += CDec(Response)
                     Col_Count += 1
                 End If

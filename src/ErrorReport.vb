@@ -68,4 +68,11 @@ Partial Public Class ErrorReport
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Writes Text as the whole content of the file at FilePath, replacing any earlier report.
+    ''' </summary>
+    Public Shared Sub CreateText(ByVal FilePath As String, ByVal Text As String)
+        My.Computer.FileSystem.WriteAllText(FilePath, Text, False)
+    End Sub
+
 End Class

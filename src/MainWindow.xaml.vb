@@ -12,6 +12,62 @@ Class MainWindow
         My.Application.ShowSplash()
     End Sub
 
+    Private Sub MainWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+        For Each SessionTypeRow As DataRow In My.Application.SessionTypesDataset.Tables(0).Rows
+            ComboBoxSessionTypes.Items.Add(SessionTypeRow("Long Name"))
+        Next
+        LoadProfiles()
+    End Sub
+
+    ''' <summary>
+    ''' Lists the profile folders, once each folder's Client.csv holds its name, and selects
+    ''' CurrentlySelectedProfile, which a new or renamed profile sets.
+    ''' </summary>
+    Sub LoadProfiles()
+        Dim SelectedProfile As String = My.Application.CurrentlySelectedProfile
+        My.Application.CheckforFoldernameDiscrepancies()
+        ListBoxProfiles.Items.Clear()
+        For Each ProfileFolder As IO.DirectoryInfo In New IO.DirectoryInfo(My.Application.ProfilesFolder).GetDirectories()
+            ListBoxProfiles.Items.Add(ProfileFolder.Name)
+        Next
+        ListBoxProfiles.SelectedItem = SelectedProfile
+    End Sub
+
+    Private Sub ListBoxProfiles_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles ListBoxProfiles.SelectionChanged
+        My.Application.CurrentlySelectedProfile = ListBoxProfiles.SelectedItem
+        ButtonEditProfile.IsEnabled = ListBoxProfiles.SelectedItem IsNot Nothing
+        ButtonResults.IsEnabled = ButtonEditProfile.IsEnabled
+        ButtonAccuracy.IsEnabled = ButtonEditProfile.IsEnabled
+    End Sub
+
+    Private Sub Button_Click_NewProfile(sender As Object, e As RoutedEventArgs)
+        Dim ProfileWindow As New EditProfileWindow("", True)
+        ProfileWindow.Owner = Me
+        ProfileWindow.ShowDialog()
+        LoadProfiles()
+    End Sub
+
+    Private Sub Button_Click_EditProfile(sender As Object, e As RoutedEventArgs)
+        Dim ProfileWindow As New EditProfileWindow(My.Application.CurrentlySelectedProfile, False)
+        ProfileWindow.Owner = Me
+        ProfileWindow.ShowDialog()
+        LoadProfiles()
+    End Sub
+
+    Private Sub Button_Click_Results(sender As Object, e As RoutedEventArgs)
+        Dim ResultsDataSet As New DataSet
+        My.Application.CSV.ReadCSVintoDataset(My.Application.ProfilesFolder & My.Application.CurrentlySelectedProfile & My.Application.CurrentResults, ResultsDataSet, 0)
+        Dim Results As New ResultsWindow(ResultsDataSet, My.Application.CurrentlySelectedProfile)
+        Results.Owner = Me
+        Results.ShowDialog()
+    End Sub
+
+    Private Sub Button_Click_Accuracy(sender As Object, e As RoutedEventArgs)
+        Dim Accuracy As New AccuracyWindows(My.Application.CurrentlySelectedProfile)
+        Accuracy.Owner = Me
+        Accuracy.ShowDialog()
+    End Sub
+
     Private Sub StimulusWindow_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         ' If the Enter key is pressed, run the application.
 
@@ -25,6 +81,8 @@ Class MainWindow
         ' Show the Settings Window when the Settings button is clicked. The Settings Window allows the user to change application settings.
         Dim settings = New SettingsWindow()
         settings.ShowDialog()
+        ' The save folder may have changed.
+        LoadProfiles()
     End Sub
 
 
@@ -46,9 +104,15 @@ Class MainWindow
     ''' shown again.
     ''' </summary>
     Sub Run()
-        ' Hide the main window and open the RunWindow. The RunWindow contains the actual stimulus to be presented.
+        ' Hide the main window and open the StimulusWindow, which presents the stimuli, for the chosen profile and session type.
+        If ListBoxProfiles.SelectedItem Is Nothing Or ComboBoxSessionTypes.SelectedItem Is Nothing Then
+            MsgBox("Please choose a profile and a session type.", MsgBoxStyle.Information)
+            Exit Sub
+        End If
+        Dim SessionType As String = Nothing
+        My.Application.GetinfoFromSessionTypesFile("Long Name", ComboBoxSessionTypes.SelectedItem, "Short Name", SessionType)
         Me.Hide()
-        Dim window = New RunWindow()
+        Dim window = New StimulusWindow(My.Application.CurrentlySelectedProfile, SessionType)
         window.Show()
     End Sub
 

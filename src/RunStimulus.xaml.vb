@@ -8,18 +8,14 @@ Imports System.Windows.Media.TextFormatting
 Partial Public Class StimulusWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents Timer1 As System.Windows.Threading.DispatcherTimer
+    Friend WithEvents Timer1 As New System.Windows.Threading.DispatcherTimer
 
-    Friend WithEvents FlashTimer As System.Windows.Threading.DispatcherTimer
+    Friend WithEvents FlashTimer As New System.Windows.Threading.DispatcherTimer
 
-    Friend WithEvents FlashStopWatch As System.Diagnostics.Stopwatch
-
-    Friend WithEvents Label_Trial As System.Windows.Controls.Label
-
-    Friend WithEvents Image1 As System.Windows.Controls.Image
+    Friend WithEvents FlashStopWatch As New System.Diagnostics.Stopwatch
 
     'Define Variables
-    Dim StopWtch As Stopwatch
+    Dim StopWtch As New Stopwatch
     Dim CurrentDate As String
     Dim CurrentTime As String
     Dim CurrentSentenceRow As Integer
@@ -54,9 +50,9 @@ Partial Public Class StimulusWindow
     Dim RepresentTrials As Integer
     Dim TimeElapsed As Decimal
     Dim BiofeedbackPromptMSG As String
-    Dim BioFeedbackPromptList As List(Of Integer)
-    Dim PureToneList_Random As List(Of Integer)
-    Dim MotivatorFeedbackPromptList As List(Of String)
+    Dim BioFeedbackPromptList As New List(Of Integer)
+    Dim PureToneList_Random As New List(Of Integer)
+    Dim MotivatorFeedbackPromptList As New List(Of String)
     Dim Self_EvalMSG_YN As String
     Dim ClinicianPrompt As String 'Subcategory
     Dim CurrentSentence As String
@@ -72,7 +68,7 @@ Partial Public Class StimulusWindow
     ''' This is 1-based. Advance moves it forward before the row is read.
     ''' </summary>
     Dim StimulusWordRowNumber As Integer 'Variable for stimulus in Word Dataset
-    Dim SentenceDataSet As DataSet 'Variable for Sentence Subdataset(Sentence Dataset that was fetched at the beginning)
+    Dim SentenceDataSet As New DataSet 'Variable for Sentence Subdataset(Sentence Dataset that was fetched at the beginning)
 
     Public Sub RandomizeSelfEvalPrompt()
         'Self Evaluation

@@ -27,7 +27,7 @@ Partial Public Class StimulusWindow
     Dim BreakPoint3 As Integer
     Dim BreakPoint4 As Integer
     Dim KRFeedback As String
-    Dim BiofeedbackPrompt As Integer
+    Dim BiofeedbackPrompt As Integer = -1
     Dim GroupBiofeedbackPrompts As String
     Dim BiofeedbackPromptIMG_ON As String
     Dim BiofeedbackPromptIMG_OFF As String
@@ -53,7 +53,7 @@ Partial Public Class StimulusWindow
     Dim CompletedFourthFeedback As Boolean
     Dim CompletedFifthFeedback As Boolean
     Dim CompletedSixthFeedback As Boolean
-    Dim CuePromptList As List(Of String)
+    Dim CuePromptList As New List(Of String)
 
     ''' <summary>
     ''' Each call takes only the first matching branch, in this order: self-evaluation, KR, KP,

@@ -7,18 +7,12 @@ Imports System.Windows.Forms
 
 Partial Public Class StimulusWindow
     Inherits System.Windows.Window
-    Implements System.Windows.Markup.IComponentConnector
 
     Private InBreak As Boolean
-    Private InitialHeight As Integer
+    Private InitialHeight As Integer = -99
     Private Trials_WarningMSG As Integer
-    Private LoadingWindow As LoadingWindow
-    Friend WithEvents SessionStopWatch As Stopwatch
-
-    Friend WithEvents Grid1 As System.Windows.Controls.Grid
-    Friend WithEvents Label_Aux_MSG As System.Windows.Controls.Label
-
-    Private _contentLoaded As Boolean
+    Private LoadingWindow As New LoadingWindow
+    Friend WithEvents SessionStopWatch As New Stopwatch
 
     Private Sub StimulusWindow_Initialized(sender As Object, e As EventArgs)
         'show Loading Window
@@ -200,72 +194,11 @@ Partial Public Class StimulusWindow
 
     End Sub
     Private Sub StimulusWindow_Closed(sender As Object, e As EventArgs)
-
+        ' The main window was hidden by Run.
+        Application.MainWindow.Show()
     End Sub
 
     Private Sub StimulusWindow_IsVisibleChanged(sender As Object, e As DependencyPropertyChangedEventArgs)
 
-    End Sub
-
-    <System.Diagnostics.DebuggerNonUserCode(),
-     System.CodeDom.Compiler.GeneratedCode("PresentationBuildTasks", "4.0.0.0")>
-    Public Sub InitializeComponent() Implements System.Windows.Markup.IComponentConnector.InitializeComponent
-        If _contentLoaded Then
-            Return
-        End If
-        _contentLoaded = True
-        Dim resourceLocater As System.Uri = New System.Uri("/Challenge;component/stimuluswindow.xaml", System.UriKind.Relative)
-        System.Windows.Application.LoadComponent(Me, resourceLocater)
-    End Sub
-
-    <System.Diagnostics.DebuggerNonUserCode(),
-     System.CodeDom.Compiler.GeneratedCode("PresentationBuildTasks", "4.0.0.0"),
-     System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)>
-    Public Sub Connect(ByVal connectionId As Integer, ByVal target As Object) Implements System.Windows.Markup.IComponentConnector.Connect
-        If (connectionId = 1) Then
-            Me.Grid1 = CType(target, System.Windows.Controls.Grid)
-            Return
-        End If
-        If (connectionId = 2) Then
-            Me.Label_Number = CType(target, System.Windows.Controls.Label)
-            Return
-        End If
-        If (connectionId = 3) Then
-            Me.Label_Trial = CType(target, System.Windows.Controls.Label)
-            Return
-        End If
-        If (connectionId = 4) Then
-            Me.DG1 = CType(target, System.Windows.Controls.DataGrid)
-            Return
-        End If
-        If (connectionId = 5) Then
-            Me.DGTest = CType(target, System.Windows.Controls.DataGrid)
-            Return
-        End If
-        If (connectionId = 6) Then
-            Me.Image1 = CType(target, System.Windows.Controls.Image)
-            Return
-        End If
-        If (connectionId = 7) Then
-            Me.TextBlock_Word = CType(target, System.Windows.Controls.TextBlock)
-            Return
-        End If
-        If (connectionId = 8) Then
-            Me.Image2 = CType(target, System.Windows.Controls.Image)
-            Return
-        End If
-        If (connectionId = 9) Then
-            Me.Label_Timer = CType(target, System.Windows.Controls.Label)
-            Return
-        End If
-        If (connectionId = 10) Then
-            Me.LBLCuePrompt = CType(target, System.Windows.Controls.Label)
-            Return
-        End If
-        If (connectionId = 11) Then
-            Me.Label_Aux_MSG = CType(target, System.Windows.Controls.Label)
-            Return
-        End If
-        Me._contentLoaded = True
     End Sub
 End Class

@@ -21,12 +21,12 @@ Public Class Updater
 
 
     Public Sub CheckForUpdatesToolStrip()
-        Dim threadUpdater As New Threading.Thread(AddressOf CheckForUpdates)
+        Dim threadUpdater As New System.Threading.Thread(AddressOf CheckForUpdates)
         SenderRoutine = "ToolStripMenu"
         threadUpdater.Start()
     End Sub
     Public Sub CheckForUpdatesNotToolStrip()
-        Dim threadUpdater As New Threading.Thread(AddressOf CheckForUpdates)
+        Dim threadUpdater As New System.Threading.Thread(AddressOf CheckForUpdates)
         SenderRoutine = "NotToolStripMenu"
         threadUpdater.Start()
     End Sub

@@ -13,7 +13,7 @@ Partial Public Class StimulusWindow
     Dim CurrentDateTimeFile As String
     Dim Response As String
     Dim CurrentLevel As Integer
-    Dim Iteration As Integer
+    Dim Iteration As Integer = -1
     Dim ProbeTF As Boolean
     Dim Length As String
     Dim Complexity As String
@@ -28,9 +28,9 @@ Partial Public Class StimulusWindow
     Dim ShowTimer As Boolean
     Dim FeedbackFrequency As Integer
     Dim EndLevelOverride As Integer
-    Dim KRFeedbackList_Random As List(Of Integer)
-    Dim KPFeedbackList_Random As List(Of Integer)
-    Dim SelfEvalPromptList As List(Of Integer)
+    Dim KRFeedbackList_Random As New List(Of Integer)
+    Dim KPFeedbackList_Random As New List(Of Integer)
+    Dim SelfEvalPromptList As New List(Of Integer)
     Dim Self_Eval As Boolean
     Dim Self_EvalType As String
     Dim SelfEvalMSGPrompt As Boolean
@@ -45,33 +45,30 @@ Partial Public Class StimulusWindow
     Dim ModeDescriptive As String
     Dim SessionType As String
     Dim RType1, RType2, RType3, RType4, RType5, RType6, RType7, RType8, RType9, RType10, RType11, RType12 As String
-    Dim FirstTrial As Boolean
+    Dim FirstTrial As Boolean = True
     Dim CompletedResponseFeedback As Boolean
     Dim ExaminerMode As Boolean
-    Dim TempDataSet As DataSet
-    Dim SeedWordDataSetNonWord As DataSet
-    Dim SeedWordDataSetSyllableOnly As DataSet
-    Dim SeedWordDataSet1SylSimp As DataSet
-    Dim SeedWordDataSet1SylComp As DataSet
-    Dim SeedWordDataSet2SylSimp As DataSet
-    Dim SeedWordDataSet2SylComp As DataSet
-    Dim SeedWordDataSetAll1 As DataSet
-    Dim SeedWordDataSetAll2 As DataSet
-    Dim SeedWordDataSetAll3 As DataSet
-    Dim StimulusDataSet As DataSet
-    Dim StimuliLevelsDataSet As DataSet
-    Dim StimuliLevelDescriptivesDataSet As DataSet
-    Dim PromptList As List(Of String)
-    Dim CSV2 As CSV
+    Dim TempDataSet As New DataSet
+    Dim SeedWordDataSetNonWord As New DataSet
+    Dim SeedWordDataSetSyllableOnly As New DataSet
+    Dim SeedWordDataSet1SylSimp As New DataSet
+    Dim SeedWordDataSet1SylComp As New DataSet
+    Dim SeedWordDataSet2SylSimp As New DataSet
+    Dim SeedWordDataSet2SylComp As New DataSet
+    Dim SeedWordDataSetAll1 As New DataSet
+    Dim SeedWordDataSetAll2 As New DataSet
+    Dim SeedWordDataSetAll3 As New DataSet
+    Dim StimulusDataSet As New DataSet
+    Dim StimuliLevelsDataSet As New DataSet
+    Dim StimuliLevelDescriptivesDataSet As New DataSet
+    Dim PromptList As New List(Of String)
+    Dim CSV2 As New CSV
+    ''' <summary>
+    ''' The running program, so that Application.X reads its members.
+    ''' </summary>
+    Dim Application As Challenge.Application = My.Application
 
-    Friend WithEvents BreakTimer As System.Windows.Threading.DispatcherTimer
-    Friend WithEvents Label_Number As System.Windows.Controls.Label
-    Friend WithEvents DG1 As System.Windows.Controls.DataGrid
-    Friend WithEvents DGTest As System.Windows.Controls.DataGrid
-    Friend WithEvents TextBlock_Word As System.Windows.Controls.TextBlock
-    Friend WithEvents Image2 As System.Windows.Controls.Image
-    Friend WithEvents Label_Timer As System.Windows.Controls.Label
-    Friend WithEvents LBLCuePrompt As System.Windows.Controls.Label
+    Friend WithEvents BreakTimer As New System.Windows.Threading.DispatcherTimer
 
 
 #Region "Choose Stimuli to output"
