@@ -492,7 +492,8 @@ Partial Public Class StimulusWindow
     Public Sub ChangeLabel()
         'This module Controls what happens for transitioning between two trials
         TextBlock_Word.Text = ""
-        Image1.Source = Nothing
+        ' With PersistentStimuli the picture stays on screen through the blank.
+        If PersistentStimuli = False Then Image1.Source = Nothing
         Timer1.Start()
     End Sub
     Public Sub RecordTime()

@@ -194,6 +194,7 @@ Partial Public Class StimulusWindow
 
     End Sub
     Private Sub StimulusWindow_Closed(sender As Object, e As EventArgs)
+        SessionTimer.Stop()
         ' The main window was hidden by Run.
         Application.MainWindow.Show()
     End Sub
