@@ -122,7 +122,10 @@ Public Class CSV
                 builder = New System.Text.StringBuilder
 
                 For Each col As DataColumn In table.Columns
-                    builder.Append(sep).Append(row(col.ColumnName))
+                    ' A value holding the separator, a quote or a line break is quoted, as the reader expects.
+                    Dim value As String = row(col.ColumnName).ToString
+                    If value.Contains(sepChar) OrElse value.Contains("""") OrElse value.Contains(vbCr) OrElse value.Contains(vbLf) Then value = """" & value.Replace("""", """""") & """"
+                    builder.Append(sep).Append(value)
                     sep = sepChar
                 Next
                 writer.WriteLine(builder.ToString())

@@ -42,6 +42,7 @@ Public Class CsvTests
         Table.Columns.Add("Session Type")
         Table.Rows.Add("car", "1", "Treatment")
         Table.Rows.Add("door", "0.5", "Treatment")
+        Table.Rows.Add("Yes, correct!", "0;1", "Say ""door""")
         Dim FileName = IO.Path.Combine(Folder, "Results.csv")
         Dim Reader As New CSV
 
