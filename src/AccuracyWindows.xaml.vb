@@ -77,7 +77,7 @@ Public Class AccuracyWindows
         ' i advances only for matched files.
         For Each Info In FolderInfo.GetFiles.OrderBy(Function(x) x.LastWriteTime)
             Dim FnameL As Integer = Info.Name.Length
-            If FnameL >= Fname_String.Length Or FnameL >= Fname2_String.Length Then ' Limit to files that are greater or equal to the string length to avoid errors 
+            If FnameL >= Fname_String.Length And FnameL >= Fname2_String.Length And FnameL >= Fname3_String.Length Then ' Limit to files that are greater or equal to the string length to avoid errors 
                 Dim Temp As String
                 Dim Temp1 As String = Info.Name
                 If Temp1.Substring(0, Fname_String.Length) = Fname_String Or Temp1.Substring(0, Fname2_String.Length) = Fname2_String Or Temp1.Substring(0, Fname3_String.Length) = Fname3_String Then
@@ -168,9 +168,10 @@ Public Class AccuracyWindows
     End Sub
     'Accuracy Calculation for each sound
     Public Sub CalculateAccuracy(DSet As DataSet, ByRef ACC As Decimal, SearchString As String)
-        ' A response of "X" is skipped entirely, so it neither scores nor counts toward the
-        ' divisor. A re-presented trial's compound response, such as "0;1", counts as the program's
-        ' accuracy counts it (DetermineIfCompoundResponse); any other response must parse as a decimal.
+        ' A response of "X", or an empty one, is skipped entirely, so it neither scores nor counts
+        ' toward the divisor. A re-presented trial's compound response, such as "0;1", counts as
+        ' the program's accuracy counts it (DetermineIfCompoundResponse); any other response must
+        ' parse as a decimal.
         Dim Col_Count As Integer = 0
         Dim N As Integer = DSet.Tables(0).Rows.Count
         Dim Score As Decimal
@@ -180,7 +181,7 @@ Public Class AccuracyWindows
             Response = DSet.Tables(0).Rows(Row).Item("Response")
             If DSet.Tables(0).Rows(Row).Item("Category") = SearchString Then
 
-                If Response <> "X" Then
+                If Response <> "X" And Response <> "" Then
                     My.Application.DetermineIfCompoundResponse(Response)
                     Score += CDec(Response)
                     Col_Count += 1
@@ -210,7 +211,7 @@ Public Class AccuracyWindows
             ' Both categories go into one pooled average, not an average of two averages.
             If DSet.Tables(0).Rows(Row).Item("Category") = SearchString1 Or DSet.Tables(0).Rows(Row).Item("Category") = SearchString2 Then
 
-                If Response <> "X" Then
+                If Response <> "X" And Response <> "" Then
                     My.Application.DetermineIfCompoundResponse(Response)
                     Score += CDec(Response)
                     Col_Count += 1

@@ -675,9 +675,9 @@ Class Application
 
     ''' <summary>
     ''' Averages the Number responses that end at CurrentRow, walking up toward row 0, as a
-    ''' percentage. "X" rows, and rows of another date when MatchDate is True, add nothing but still
-    ''' count in the divisor. For example, ten trials with seven "1", two "0" and one "X" give 70.
-    ''' CurrentRow must be at least Number - 1.
+    ''' percentage. "X" and empty rows, and rows of another date when MatchDate is True, add nothing
+    ''' but still count in the divisor. For example, ten trials with seven "1", two "0" and one "X"
+    ''' give 70. CurrentRow must be at least Number - 1.
     ''' </summary>
     Public Sub CalculateAccuracyofTrials(ByVal DSet As DataSet, ByRef ACC As Decimal, ByRef Number As Decimal, ByVal CurrentRow As Integer, ByVal MatchDate As Boolean)
 
@@ -699,7 +699,7 @@ Class Application
         'new on Jan 10,2013- for loop made over recursive call with next line
         For i = 1 To Convert.ToInt32(Number)
             tmpResponse = DSet.Tables(0).Rows(CurrentRow)("Response")
-            If Not tmpResponse = "X" Then
+            If Not tmpResponse = "X" And tmpResponse <> "" Then
                 'check if it is compound response (only takes into account the first answer if a compound response happens
                 DetermineIfCompoundResponse(tmpResponse)
                 If MatchDate = True Then
@@ -753,9 +753,9 @@ Class Application
         Next
     End Sub
     ''' <summary>
-    ''' Only rows whose Session Type equals SearchString count, and here "X" rows are left out of
-    ''' the divisor as well. For example, 1, X, 0, 1 in the matching rows give 2 / 3 * 100. If no
-    ''' matching row holds anything but "X", Number stays 0 and the division throws.
+    ''' Only rows whose Session Type equals SearchString count, and here "X" and empty rows are left
+    ''' out of the divisor as well. For example, 1, X, 0, 1 in the matching rows give 2 / 3 * 100.
+    ''' If no matching row holds anything but "X" or nothing, Number stays 0 and the division throws.
     ''' </summary>
     Public Sub CalculateTotalAccuracyByString(ByVal DSet As DataSet, ByRef ACC As Decimal, ByVal SearchString As String)
         Dim Number As Integer = 0
@@ -766,7 +766,7 @@ Class Application
         For index = 0 To Rows - 1
             tmpResponse = DSet.Tables(0).Rows(tmpCount)("Response")
             If DSet.Tables(0).Rows(tmpCount)("Session Type") = SearchString Then
-                If tmpResponse <> "X" Then
+                If tmpResponse <> "X" And tmpResponse <> "" Then
                     tmpACC = tmpACC + CDec(tmpResponse)
                     Number = Number + 1
                 End If

@@ -28,7 +28,8 @@ Public Class CSV
                     For Each currentField As String In currentRow
                         If i = 0 Then
                             NameColumns(Dset, TBL, j, currentField)
-                        Else
+                        ElseIf j < Dset.Tables(TBL).Columns.Count Then
+                            ' Fields past the last header column have no column and are dropped.
                             Dset.Tables(TBL).Rows(i - 1).Item(j) = currentField
                         End If
 
@@ -112,7 +113,7 @@ Public Class CSV
             Dim sep As String = ""
             Dim builder As New System.Text.StringBuilder
             For Each col As DataColumn In table.Columns
-                builder.Append(sep).Append(col.ColumnName)
+                builder.Append(sep).Append(QuoteField(col.ColumnName, sepChar))
                 sep = sepChar
             Next
             writer.WriteLine(builder.ToString())
@@ -122,10 +123,7 @@ Public Class CSV
                 builder = New System.Text.StringBuilder
 
                 For Each col As DataColumn In table.Columns
-                    ' A value holding the separator, a quote or a line break is quoted, as the reader expects.
-                    Dim value As String = row(col.ColumnName).ToString
-                    If value.Contains(sepChar) OrElse value.Contains("""") OrElse value.Contains(vbCr) OrElse value.Contains(vbLf) Then value = """" & value.Replace("""", """""") & """"
-                    builder.Append(sep).Append(value)
+                    builder.Append(sep).Append(QuoteField(row(col.ColumnName).ToString, sepChar))
                     sep = sepChar
                 Next
                 writer.WriteLine(builder.ToString())
@@ -142,5 +140,13 @@ Public Class CSV
             End If
         End Try
     End Sub
+
+    ''' <summary>
+    ''' A field holding the separator, a quote or a line break is quoted, as the reader expects.
+    ''' </summary>
+    Private Function QuoteField(value As String, sepChar As String) As String
+        If value.Contains(sepChar) OrElse value.Contains("""") OrElse value.Contains(vbCr) OrElse value.Contains(vbLf) Then value = """" & value.Replace("""", """""") & """"
+        Return value
+    End Function
 
 End Class

@@ -34,9 +34,9 @@ Partial Public Class ErrorReport
                 Dim er As New ErrorReport
                 Dim ReturnMessage As String
 
-                ' Builds a form body with two fields, Program and Msg. Msg carries the title,
-                ' version, OS name and OS version ahead of the original message.
-                FullMessage = "Program=" + My.Application.Info.ProductName + "&Msg=" + My.Application.Info.Title + " " + My.Application.Info.Version.ToString + " - " + My.Computer.Info.OSFullName.ToString + " - " + My.Computer.Info.OSVersion.ToString + " - " + FullMessage
+                ' Builds a form body with two url-encoded fields, Program and Msg. Msg carries the
+                ' title, version, OS name and OS version ahead of the original message.
+                FullMessage = "Program=" + System.Net.WebUtility.UrlEncode(My.Application.Info.ProductName) + "&Msg=" + System.Net.WebUtility.UrlEncode(My.Application.Info.Title + " " + My.Application.Info.Version.ToString + " - " + My.Computer.Info.OSFullName.ToString + " - " + My.Computer.Info.OSVersion.ToString + " - " + FullMessage)
                 PHPSubmit.Submit(FullMessage, URL, ReturnMessage)
 
             Catch ex As Exception

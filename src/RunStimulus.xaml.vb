@@ -122,9 +122,8 @@ Partial Public Class StimulusWindow
         Dim rdm As New Random
         'AddRows
         If KPFeedbackList_Random.Count > 0 Then
-            ' The upper bound is exclusive and is passed as Count - 1, so the last KP trial in the
-            ' list is never picked. With one entry, index 0 is always chosen.
-            Dim index As Integer = rdm.Next(0, KPFeedbackList_Random.Count - 1)
+            ' Any KP trial in the list may be picked. With one entry, index 0 is always chosen.
+            Dim index As Integer = rdm.Next(0, KPFeedbackList_Random.Count)
             SelfEvalPromptList.Add(KPFeedbackList_Random.Item(index))
         End If
     End Sub
@@ -160,10 +159,10 @@ Partial Public Class StimulusWindow
                     ' trial.
                     While specialbreak = False
                         DuplicatesFound = False
-                        ' Random.Next excludes its upper bound, so the draw covers BlockSize - 1
+                        ' Random.Next excludes its upper bound, so the draw covers the BlockSize
                         ' trials from i. For example, i = 11 and BlockSize = 10 give trials 11 to
-                        ' 19.
-                        Dim PureronePresentTrial As Integer = rdm.Next(i, i + (BlockSize - 1))
+                        ' 20.
+                        Dim PureronePresentTrial As Integer = rdm.Next(i, i + BlockSize)
                         For Each item As Integer In BioFeedbackPromptList
                             If item = PureronePresentTrial Then
                                 DuplicatesFound = True
@@ -176,7 +175,7 @@ Partial Public Class StimulusWindow
                         End If
                     End While
                 Else
-                    Dim PureronePresentTrial As Integer = rdm.Next(i, i + (BlockSize - 1))
+                    Dim PureronePresentTrial As Integer = rdm.Next(i, i + BlockSize)
                     PureToneList_Random.Add(PureronePresentTrial)
                 End If
             End If 'PureToneTrial = 99

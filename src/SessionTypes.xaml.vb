@@ -38,6 +38,8 @@ Partial Public Class SessionTypes
     End Sub
 
     Private Sub ListboxSessionTypes_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles ListboxSessionTypes.SelectionChanged
+        ' Clearing the list on reload leaves nothing selected.
+        If ListboxSessionTypes.SelectedItem Is Nothing Then Exit Sub
         SelectedSessionType = ListboxSessionTypes.SelectedItem.ToString
         LBLSessionType.Content = "Session Type: " & SelectedSessionType
         ' Refresh only once both a session type and a setting are chosen. While the lists load,
@@ -49,6 +51,7 @@ Partial Public Class SessionTypes
     End Sub
 
     Private Sub ListboxValues_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles ListboxValues.SelectionChanged
+        If ListboxValues.SelectedItem Is Nothing Then Exit Sub
         SelectedVariable = ListboxValues.SelectedItem.ToString
         If Not SelectedSessionType = Nothing Then
             UpdateLabel()
@@ -81,6 +84,12 @@ Partial Public Class SessionTypes
             i += 1
         Next
         My.Application.SessionTypesDataset.Tables(0).Rows(i).Item(SelectedVariable) = TXTBoxValue.Text
+        If SelectedVariable = "Long Name" Then
+            ' The list shows the new name, and the row is found again by it.
+            SelectedSessionType = TXTBoxValue.Text
+            ListboxSessionTypes.Items(i) = SelectedSessionType
+            ListboxSessionTypes.SelectedIndex = i
+        End If
 
         ' The edit is committed in the dataset before the table is written to the CSV file.
         My.Application.SessionTypesDataset.AcceptChanges()

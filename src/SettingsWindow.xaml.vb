@@ -76,7 +76,7 @@ Public Class SettingsWindow
         End If
 
         ' The size is matched as text, so a stored 48 selects "48". A size not in the list leaves
-        ' nothing selected.
+        ' nothing selected, and saving then keeps the stored size.
         Combobox_FontSize.SelectedItem = My.Settings.FontSize.ToString
 
         Combobox_FontSize.Focus()
@@ -86,7 +86,7 @@ Public Class SettingsWindow
 
     Sub UpdateData()
         My.Settings.ISI = TextBox_ISI.Text
-        My.Settings.FontSize = CInt(Combobox_FontSize.SelectedItem)
+        If Combobox_FontSize.SelectedItem IsNot Nothing Then My.Settings.FontSize = CInt(Combobox_FontSize.SelectedItem)
         My.Settings.RandomProbe = RandomProbeTF
 
         If CheckBoxFullScreen.IsChecked = True Then

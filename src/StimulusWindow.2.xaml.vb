@@ -286,9 +286,8 @@ Partial Public Class StimulusWindow
                 PromptMSG = BreakPrompt + PressSpaceToContinueMsg
             End If
             If BreakTime <> Nothing Then
-                ' BreakTime is in seconds. Assigning the quotient to an Integer rounds to the
-                ' nearest even number: 90 s gives 2, and 150 s also gives 2.
-                Dim BreakTimeMinutes As Integer = BreakTime / 60
+                ' BreakTime is in seconds and is shown in minutes to one decimal: 90 s gives 1.5.
+                Dim BreakTimeMinutes As Double = Math.Round(BreakTime / 60, 1)
                 If BreakPrompt_2 <> Nothing Then
                     ' A timed break shows no "Press the Space key" text. InBreak and the break
                     ' timers are started here instead.

@@ -471,7 +471,7 @@ Partial Public Class StimulusWindow
                     Dim rand As New Random()
 
                     For i = 1 To NumberofBlocksPerGroupedBlock - NumberofBiofeedbackPrompts
-                        Z2 = rand.Next(0, BioFeedbackPromptList.Count - 1)
+                        Z2 = rand.Next(0, BioFeedbackPromptList.Count)
                         BioFeedbackPromptList.RemoveAt(Z2)
                     Next
 
@@ -498,7 +498,7 @@ Partial Public Class StimulusWindow
                     Dim rand As New Random()
 
                     For i = 1 To TotalBlocksPerSession - NumberofBiofeedbackPrompts
-                        Z2 = rand.Next(0, BioFeedbackPromptList.Count - 1)
+                        Z2 = rand.Next(0, BioFeedbackPromptList.Count)
                         BioFeedbackPromptList.RemoveAt(Z2)
                     Next
                 End If
@@ -603,11 +603,11 @@ Partial Public Class StimulusWindow
                 Dim index = 0
                 ' BlockSize/4 distinct trials are picked where IsEven is false. Random.Next
                 ' excludes its upper bound, so picks run from lookaheadthreshold to
-                ' lookaheadthreshold + BlockSize - 2. BlockSize 20 from trial 11 gives 5 trials
-                ' within 11 to 29. The range must hold that many such values for the loop to end.
+                ' lookaheadthreshold + BlockSize - 1. BlockSize 20 from trial 11 gives 5 trials
+                ' within 11 to 30. The range must hold that many such values for the loop to end.
                 Dim percentage As Integer = BlockSize / 4
                 While index <> percentage
-                    Dim next_one = rand.Next(lookaheadthreshold, lookaheadthreshold + (BlockSize - 1))
+                    Dim next_one = rand.Next(lookaheadthreshold, lookaheadthreshold + BlockSize)
                     Dim is_new = True
                     If My.Application.IsEven(next_one) = False Then
                         For Each NumVar As Integer In KPFeedbackList_Random
@@ -691,7 +691,7 @@ Partial Public Class StimulusWindow
 
             Dim rand As New Random()
 
-            If KRFeedback = "FREQ" Then
+            If KRFeedback = "FREQ" And KRFeedbackFeedbackFreq <> -1 Then
                 Dim ranK_Freq_KRFeedback As Integer = StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1)("FREQ_KRFeedback")
                 ' Trials already chosen for KP feedback are dropped here, so KR is not scheduled
                 ' on a KP trial. RandomizeKPFeedbacks has to run first for this to hold.

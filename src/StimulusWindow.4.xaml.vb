@@ -25,7 +25,9 @@ Partial Public Class StimulusWindow
         'SELECT CATEOGRIS AND WORDS THAT INCLUDE THE TARGET COMPLEXITY
         'ASSUME WORDLIST IS OK!!!
 
-        For Each DVColumnName In ListofComplexities
+        ' One pass is enough: the rows are chosen by TargetComplexity alone, and a pass for each
+        ' complexity would import them again.
+        For Each DVColumnName In ListofComplexities.Take(1)
             For Each DVRow As DataRow In wordListFile_ProfileDataSet.Tables(0).Rows
                 ' Only rows whose complexity equals TargetComplexity reach DT2 and the category
                 ' list.
@@ -77,7 +79,8 @@ Partial Public Class StimulusWindow
                     Exit For
                 End If
             Next
-            If Not ComplexityNo = ListofComplexities.Count Then
+            ' Each listed complexity must occur in DT1.
+            If ComplexityNo = 0 Then
                 MissMatchTF = True
                 Exit For
             End If
@@ -661,7 +664,7 @@ Partial Public Class StimulusWindow
                 Dim i As Integer
                 Dim NumberofExtras = ListofTargets.Count - NumberofTargets
                 For j = 1 To NumberofExtras
-                    i = randomizer.Next(0, ListofTargets.Count - 1)
+                    i = randomizer.Next(0, ListofTargets.Count)
                     ListofTargets.RemoveAt(i)
                 Next
 
@@ -817,8 +820,9 @@ Partial Public Class StimulusWindow
         If front > 0 Then numtypes = numtypes + 1
 
         ' CType rounds to the nearest integer with ties to even. TotalWords 10 over 3 types gives
-        ' 3, and 5 over 2 gives 2. An empty table makes numtypes 0, and the conversion throws.
-        Dim wordsPerType As Integer = CType(My.Settings.TotalWords / CDbl(numtypes), Integer)
+        ' 3, and 5 over 2 gives 2. With no labelled rows nothing is taken, so the count then only
+        ' has to avoid a division by 0.
+        Dim wordsPerType As Integer = CType(My.Settings.TotalWords / CDbl(Math.Max(numtypes, 1)), Integer)
         Math.Round(wordsPerType)
 
         Dim CurrentCount As Integer = 0

@@ -76,9 +76,9 @@ Public Class Updater
                         File.Delete(My.Application.AppDataPath & UpdaterAppName)
                     Catch ex As Exception
                     End Try
-                    My.Computer.FileSystem.CopyFile(My.Application.Info.DirectoryPath.ToString & UpdaterAppName, My.Application.AppDataPath & UpdaterAppName)  'Copies updater to appdatapath
-
                     Try
+                        My.Computer.FileSystem.CopyFile(My.Application.Info.DirectoryPath.ToString & UpdaterAppName, My.Application.AppDataPath & UpdaterAppName)  'Copies updater to appdatapath
+
                         Dim newProcess As New Process
                         Dim newProcessInfo As New ProcessStartInfo(My.Application.AppDataPath & UpdaterAppName)
 
@@ -86,6 +86,7 @@ Public Class Updater
                         newProcess.Start()
                         End
                     Catch ex As Exception
+                        MsgBox("The updater could not be started. " & ex.Message, MsgBoxStyle.Exclamation, My.Application.Info.ProductName)
                     End Try
 
                 ElseIf Choice = Windows.MessageBoxResult.Cancel Then

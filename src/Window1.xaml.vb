@@ -270,7 +270,8 @@ Partial Public Class StimulusWindow
         Dim StartIndex As Integer = 0
         Dim EndIndex As Integer = 0
         Dim IndexVarTemp As String
-        For Each EachChar In CustomResultsOutput
+        ' With no column list nothing is split, and no file is written below.
+        For Each EachChar In If(CustomResultsOutput, "")
             If EachChar = ";" Then
                 IndexVarTemp = CustomResultsOutput.Substring(StartIndex, EndIndex - StartIndex)
                 TrialsList.Add(IndexVarTemp)

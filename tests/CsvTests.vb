@@ -19,7 +19,7 @@ Public Class CsvTests
 
     <Fact>
     Public Sub ReadingAFileGivesTheHeaderAsColumnsAndTheLinesAsRows()
-        Dim FileName = WriteFile("Name,Age,Comments" & vbCrLf & """Smith, Jo"",9,likes cars" & vbCrLf & "Lee,10," & vbCrLf)
+        Dim FileName = WriteFile("Name,Age,Comments" & vbCrLf & """Smith, Jo"",9,likes cars" & vbCrLf & "Lee,10," & vbCrLf & "Kim,11,none,late" & vbCrLf)
         Dim DSet As New DataSet
         DSet.Tables.Add("Previous file").Columns.Add("Old")
 
@@ -27,11 +27,12 @@ Public Class CsvTests
 
         Assert.Equal(1, DSet.Tables.Count)
         Assert.Equal({"Name", "Age", "Comments"}, DSet.Tables(0).Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
-        Assert.Equal(2, DSet.Tables(0).Rows.Count)
+        Assert.Equal(3, DSet.Tables(0).Rows.Count)
         Assert.Equal("Smith, Jo", DSet.Tables(0).Rows(0)("Name").ToString)
         Assert.Equal("likes cars", DSet.Tables(0).Rows(0)("Comments").ToString)
         Assert.Equal("10", DSet.Tables(0).Rows(1)("Age").ToString)
         Assert.Equal("", DSet.Tables(0).Rows(1)("Comments").ToString)
+        Assert.Equal("none", DSet.Tables(0).Rows(2)("Comments").ToString)
     End Sub
 
     <Fact>
@@ -40,9 +41,10 @@ Public Class CsvTests
         Table.Columns.Add("Word")
         Table.Columns.Add("Response")
         Table.Columns.Add("Session Type")
-        Table.Rows.Add("car", "1", "Treatment")
-        Table.Rows.Add("door", "0.5", "Treatment")
-        Table.Rows.Add("Yes, correct!", "0;1", "Say ""door""")
+        Table.Columns.Add("Height, cm")
+        Table.Rows.Add("car", "1", "Treatment", "")
+        Table.Rows.Add("door", "0.5", "Treatment", "")
+        Table.Rows.Add("Yes, correct!", "0;1", "Say ""door""", "4,5")
         Dim FileName = IO.Path.Combine(Folder, "Results.csv")
         Dim Reader As New CSV
 
