@@ -78,18 +78,18 @@ Public Class AccuracyWindows
         For Each Info In FolderInfo.GetFiles.OrderBy(Function(x) x.LastWriteTime)
             Dim FnameL As Integer = Info.Name.Length
             If FnameL >= Fname_String.Length And FnameL >= Fname2_String.Length And FnameL >= Fname3_String.Length Then ' Limit to files that are greater or equal to the string length to avoid errors 
-                Dim Temp As String
-                Dim Temp1 As String = Info.Name
-                If Temp1.Substring(0, Fname_String.Length) = Fname_String Or Temp1.Substring(0, Fname2_String.Length) = Fname2_String Or Temp1.Substring(0, Fname3_String.Length) = Fname3_String Then
+                Dim Prefix As String
+                Dim FileName As String = Info.Name
+                If FileName.Substring(0, Fname_String.Length) = Fname_String Or FileName.Substring(0, Fname2_String.Length) = Fname2_String Or FileName.Substring(0, Fname3_String.Length) = Fname3_String Then
 
                     ' The first matching prefix wins. Its length is used below to cut the prefix
                     ' off the date text.
-                    If Temp1.Substring(0, Fname_String.Length) = Fname_String Then
-                        Temp = Fname_String
-                    ElseIf Temp1.Substring(0, Fname2_String.Length) = Fname2_String Then
-                        Temp = Fname2_String
-                    ElseIf Temp1.Substring(0, Fname3_String.Length) = Fname3_String Then
-                        Temp = Fname3_String
+                    If FileName.Substring(0, Fname_String.Length) = Fname_String Then
+                        Prefix = Fname_String
+                    ElseIf FileName.Substring(0, Fname2_String.Length) = Fname2_String Then
+                        Prefix = Fname2_String
+                    ElseIf FileName.Substring(0, Fname3_String.Length) = Fname3_String Then
+                        Prefix = Fname3_String
                     End If
 
                     Dim Acc_Vocalic_Front As Decimal = 0.0
@@ -106,11 +106,11 @@ Public Class AccuracyWindows
                     CalculateAccuracy(ResultsDataSet, Acc_consonantal_Front, "consonantal_front")
                     CalculateAccuracy(ResultsDataSet, Acc_consonantal_Back, "consonantal_back")
 
-                    Dim Info1 As String = Info.Name
+                    Dim DateText As String = Info.Name
                     ' The text between the prefix and the last four characters becomes the date.
                     ' For example, a 24-character name with a 10-character prefix gives
                     ' Substring(10, 10).
-                    Info1 = Info1.Substring(Temp.Length, FnameL - Temp.Length - 4)
+                    DateText = DateText.Substring(Prefix.Length, FnameL - Prefix.Length - 4)
                     ' The table starts empty and gets one row per matched file, so Rows(i) is the
                     ' row just added.
                     Dset.Tables(0).Rows.Add()
@@ -121,7 +121,7 @@ Public Class AccuracyWindows
                     Dset.Tables(0).Rows(i).Item("Syllabic") = CStr(Acc_Vocalic_All & "%")
                     Dset.Tables(0).Rows(i).Item("Consonantal Front") = CStr(Acc_consonantal_Front & "%")
                     Dset.Tables(0).Rows(i).Item("Consonantal Back") = CStr(Acc_consonantal_Back & "%")
-                    Dset.Tables(0).Rows(i).Item("Date") = Info1
+                    Dset.Tables(0).Rows(i).Item("Date") = DateText
                     i += 1
                 End If
             End If

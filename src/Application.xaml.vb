@@ -127,7 +127,7 @@ Class Application
     Public Col_Height As String = "Height"
     Public Col_Version As String = "Version"
     Public Col_TimeofResponse As String = "Response Timestamp"
-    Public ColClincianPrompt As String = "Clinician Prompt"
+    Public ColClinicianPrompt As String = "Clinician Prompt"
     Public Height As String
 
     Public CurrentlySelectedProfile As String
@@ -598,7 +598,7 @@ Class Application
         DS1.Tables(0).Columns.Add(ColSubCategory)
         DS1.Tables(0).Columns.Add(ColImage)
         DS1.Tables(0).Columns.Add(ColRhyme)
-        DS1.Tables(0).Columns.Add(ColClincianPrompt)
+        DS1.Tables(0).Columns.Add(ColClinicianPrompt)
         DS1.Tables(0).Columns.Add(ColTrial)
         DS1.Tables(0).Columns.Add(ColResponse)
         DS1.Tables(0).Columns.Add(ColResponseTime)
@@ -637,7 +637,7 @@ Class Application
         DS1.AcceptChanges()
     End Sub
 
-    Public Sub CreatClientTable()
+    Public Sub CreateClientTable()
         CreateDataTable(ClientInfoDataSet)
         AddColumns(ClientInfoDataSet, 0, 0, "Name")
         AddColumns(ClientInfoDataSet, 0, 1, "Age")

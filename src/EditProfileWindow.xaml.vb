@@ -21,7 +21,7 @@ Public Class EditProfileWindow
     ''' Enter goes through PressOk, which does nothing while OK is disabled. Escape closes without
     ''' saving.
     ''' </summary>
-    Private Sub StimulusWindow_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
+    Private Sub EditProfileWindow_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
         If Keyboard.IsKeyDown(Key.Enter) = True Then
             PressOk()
 
@@ -96,7 +96,7 @@ Public Class EditProfileWindow
             ' Check results table is setup correctly
             My.Application.FormatDataSet(My.Application.OutputDataSet)
             ' Create client info table
-            My.Application.CreatClientTable()
+            My.Application.CreateClientTable()
 
             UpdateInfo()
 
@@ -144,7 +144,7 @@ Public Class EditProfileWindow
 
 
     ''' <summary>
-    ''' Row 0 must already exist, created by CreatClientTable or loaded by LoadProfile.
+    ''' Row 0 must already exist, created by CreateClientTable or loaded by LoadProfile.
     ''' </summary>
     Public Sub UpdateInfo()
         My.Application.ClientInfoDataSet.Tables(0).Rows(0).Item("Name") = TextBoxName.Text

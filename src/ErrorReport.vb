@@ -19,8 +19,8 @@ Partial Public Class ErrorReport
         TextfileErrorReport(ErrorSummary, "Line Number:" & LineNumber, FullMessage)
 
         ' Ask if user wants to submit the error
-        Dim NewUser As MsgBoxResult = 0
-        NewUser = MessageBox.Show(My.Application.Info.ProductName + " has encountered an error and needs to close." & vbNewLine &
+        Dim Answer As MsgBoxResult = 0
+        Answer = MessageBox.Show(My.Application.Info.ProductName + " has encountered an error and needs to close." & vbNewLine &
                                   "Press 'Yes' to report this error." & vbNewLine & vbNewLine &
                                   "Error: " + ErrorSummary,
                                                     My.Application.Info.ProductName,
@@ -29,7 +29,7 @@ Partial Public Class ErrorReport
 
         ' MessageBox.Show returns a MessageBoxResult. The comparison against MsgBoxResult.Yes
         ' holds because both enums use the same value for Yes.
-        If NewUser = MsgBoxResult.Yes Then
+        If Answer = MsgBoxResult.Yes Then
             Try
                 Dim er As New ErrorReport
                 Dim ReturnMessage As String

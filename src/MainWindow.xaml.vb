@@ -68,7 +68,7 @@ Class MainWindow
         Accuracy.ShowDialog()
     End Sub
 
-    Private Sub StimulusWindow_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub MainWindow_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         ' If the Enter key is pressed, run the application.
 
         If Keyboard.IsKeyDown(Key.Enter) Then

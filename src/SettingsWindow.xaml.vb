@@ -150,7 +150,7 @@ Public Class SettingsWindow
                              MessageBoxImage.Question)
 
         If ans = MessageBoxResult.Yes Then
-            Dim Windex As Boolean = False
+            Dim ResetDone As Boolean = False
             ' This deletes the whole app data folder and its contents, then rebuilds the folders
             ' and the default setup. Any failure shows the warning instead.
             Try
@@ -162,12 +162,12 @@ Public Class SettingsWindow
                 My.Application.LoadDefaultSetup()
                 ' This is set only after all three steps succeed, so the success message never
                 ' follows a failure.
-                Windex = True
+                ResetDone = True
             Catch ex As Exception
                 MsgBox("Cannot reset to default. The program folder is being used by another process.", vbExclamation)
             End Try
 
-            If Windex Then
+            If ResetDone Then
                 MsgBox("The program has been reset to default settings.", vbInformation)
             End If
 

@@ -17,7 +17,7 @@ Partial Public Class StimulusWindow
     'recalculate point
 
     Dim PauseafterBlockPoint As Integer
-    Dim KRFeedbackFeedbackFreq As Integer
+    Dim KRFeedbackFreq As Integer
     Dim KPFeedbackPoint As Integer
     Dim KPFeedback_1 As String
     Dim KPFeedback_0 As String
@@ -47,12 +47,12 @@ Partial Public Class StimulusWindow
     Dim TotalBlocks As Integer
     Dim KRFeedbackMSG As String
     Dim KPFeedbackMSG As String
-    Dim CompletedFirstFeedback As Boolean
-    Dim CompletedSecondFeedback As Boolean
-    Dim CompletedThirdFeedback As Boolean
-    Dim CompletedFourthFeedback As Boolean
-    Dim CompletedFifthFeedback As Boolean
-    Dim CompletedSixthFeedback As Boolean
+    Dim CompletedKPFeedback As Boolean
+    Dim CompletedPause As Boolean
+    Dim CompletedBreak As Boolean
+    Dim CompletedBiofeedbackPrompt As Boolean
+    Dim CompletedLevelMove As Boolean
+    Dim CompletedModelPrompt As Boolean
     Dim CuePromptList As New List(Of String)
 
     ''' <summary>
@@ -126,7 +126,7 @@ Partial Public Class StimulusWindow
             KRFeedbackList_Random.RemoveAt(0)
             CompletedResponseFeedback = True
 
-        ElseIf KPFeedbackPoint = "-1" And My.Application.IsEven(Iteration) = False And CompletedFirstFeedback = False Then
+        ElseIf KPFeedbackPoint = "-1" And My.Application.IsEven(Iteration) = False And CompletedKPFeedback = False Then
             'KP1=right KP0=wrong KP5=not sure
             If Response = 1 Then
                 ' KPFeedbackPoint -1 gives KP feedback on trials where IsEven is false, and -2
@@ -138,9 +138,9 @@ Partial Public Class StimulusWindow
                 KPFeedbackMSG = KPFeedback_5
             End If
             MoveUpDownContinuePause("KPFeedbackPause")
-            CompletedFirstFeedback = True
+            CompletedKPFeedback = True
 
-        ElseIf KPFeedbackPoint = "-2" And My.Application.IsEven(Iteration) = True And CompletedFirstFeedback = False Then
+        ElseIf KPFeedbackPoint = "-2" And My.Application.IsEven(Iteration) = True And CompletedKPFeedback = False Then
             'KP1=right KP0=wrong KP5=not sure
             If Response = 1 Then
                 KPFeedbackMSG = KPFeedback_1
@@ -150,9 +150,9 @@ Partial Public Class StimulusWindow
                 KPFeedbackMSG = KPFeedback_5
             End If
             MoveUpDownContinuePause("KPFeedbackPause")
-            CompletedFirstFeedback = True
+            CompletedKPFeedback = True
 
-        ElseIf KPFeedbackList_Random.Count > 0 And MultipleKPFeedbackF = Iteration And CompletedFirstFeedback = False Then
+        ElseIf KPFeedbackList_Random.Count > 0 And MultipleKPFeedbackF = Iteration And CompletedKPFeedback = False Then
             'KP1=right KP0=wrong KP5=not sure
             If Response = 1 Then
                 KPFeedbackMSG = KPFeedback_1
@@ -163,57 +163,57 @@ Partial Public Class StimulusWindow
             End If
             ' In VB, comparing a string with Nothing is also true for an empty string, so a blank
             ' KPFeedback_1 counts as unset. In that case a plain pause replaces the KP message.
-            ' CompletedSecondFeedback is set so the block pause branch does not pause again for
+            ' CompletedPause is set so the block pause branch does not pause again for
             ' this trial.
             If Not KPFeedback_1 = Nothing Then
                 MoveUpDownContinuePause("KPFeedbackPause")
             Else
-                CompletedSecondFeedback = True
+                CompletedPause = True
                 MoveUpDownContinuePause("Pause")
             End If
-            CompletedFirstFeedback = True
+            CompletedKPFeedback = True
             KPFeedbackList_Random.RemoveAt(0)
 
-        ElseIf My.Application.IsMultiple(Iteration, PauseafterBlockPoint) = True And CompletedSecondFeedback = False Then
-            CompletedSecondFeedback = True
+        ElseIf My.Application.IsMultiple(Iteration, PauseafterBlockPoint) = True And CompletedPause = False Then
+            CompletedPause = True
             MoveUpDownContinuePause("Pause")
 
 
-        ElseIf Iteration = BreakPoint1 And CompletedThirdFeedback = False Or
-            Iteration = BreakPoint2 And CompletedThirdFeedback = False Or
-            Iteration = BreakPoint3 And CompletedThirdFeedback = False Or
-            Iteration = BreakPoint4 And CompletedThirdFeedback = False Then
+        ElseIf Iteration = BreakPoint1 And CompletedBreak = False Or
+            Iteration = BreakPoint2 And CompletedBreak = False Or
+            Iteration = BreakPoint3 And CompletedBreak = False Or
+            Iteration = BreakPoint4 And CompletedBreak = False Then
             ' And binds tighter than Or, so each break point is tested together with the
-            ' CompletedThirdFeedback flag.
-            CompletedThirdFeedback = True
+            ' CompletedBreak flag.
+            CompletedBreak = True
             MoveUpDownContinuePause("Break")
 
         ElseIf BiofeedbackPromptType = "Block" And BiofeedbackPromptsMSG_ON <> Nothing _
-        And GroupBiofeedbackPrompts And My.Application.IsMultiple(Iteration, (BlockSize * NumberOfConsecutiveBlocks)) And CompletedFourthFeedback = False Then
+        And GroupBiofeedbackPrompts And My.Application.IsMultiple(Iteration, (BlockSize * NumberOfConsecutiveBlocks)) And CompletedBiofeedbackPrompt = False Then
             ' Grouped prompts come every BlockSize * NumberOfConsecutiveBlocks trials. For
             ' example, BlockSize "10" and 3 blocks give trials 30, 60 and 90. BlockSize is a
             ' string that is converted to a number here.
             SetBiofeedbackPromptforCurrentBlock()
         ElseIf BiofeedbackPromptType = "Block" And BiofeedbackPromptsMSG_ON <> Nothing _
-            And GroupBiofeedbackPrompts = False And My.Application.IsMultiple(Iteration, BlockSize) And CompletedFourthFeedback = False Then
+            And GroupBiofeedbackPrompts = False And My.Application.IsMultiple(Iteration, BlockSize) And CompletedBiofeedbackPrompt = False Then
             SetBiofeedbackPromptforCurrentBlock()
-        ElseIf My.Application.IsMultiple(Iteration, RecalculatePoint) = True And Iteration > 9 And EndLevelOverride = 0 And CompletedFifthFeedback = False Then
+        ElseIf My.Application.IsMultiple(Iteration, RecalculatePoint) = True And Iteration > 9 And EndLevelOverride = 0 And CompletedLevelMove = False Then
             ' Accuracy moves are checked only after trial 9 and only while EndLevelOverride is 0.
             ' A nonzero EndLevelOverride instead forces Up at that trial in the next branch.
             Dim MoveDownUpCont As String
             MoveDownUpCont = ""
             DetermineAccuracy(MoveDownUpCont)
-            CompletedFifthFeedback = True
+            CompletedLevelMove = True
             MoveUpDownContinuePause(MoveDownUpCont)
 
-        ElseIf (Not EndLevelOverride = 0 AndAlso EndLevelOverride = Iteration) And CompletedFifthFeedback = False Then
-            CompletedFifthFeedback = True
+        ElseIf (Not EndLevelOverride = 0 AndAlso EndLevelOverride = Iteration) And CompletedLevelMove = False Then
+            CompletedLevelMove = True
             MoveUpDownContinuePause("Up")
 
-        ElseIf Not ModelPrompt = Nothing And My.Application.IsMultiple(Iteration, BlockSize) And CompletedSixthFeedback = False Then
+        ElseIf Not ModelPrompt = Nothing And My.Application.IsMultiple(Iteration, BlockSize) And CompletedModelPrompt = False Then
             ' The model prompt is written straight to the word text rather than going through
             ' MoveUpDownContinuePause.
-            CompletedSixthFeedback = True
+            CompletedModelPrompt = True
             TextBlock_Word.Text = ModelPrompt
             TypeofMSG = "Prompt"
 
@@ -236,15 +236,15 @@ Partial Public Class StimulusWindow
     Public Sub Probe_ContinueInput()
 
         ' In probe mode, a break waits until the re-presentations of the current trial are done.
-        If (Iteration = BreakPoint1 And CompletedThirdFeedback = False And
+        If (Iteration = BreakPoint1 And CompletedBreak = False And
             TrialRepresentationsCompleted = True) Or
-            (Iteration = BreakPoint2 And CompletedThirdFeedback = False And
+            (Iteration = BreakPoint2 And CompletedBreak = False And
             TrialRepresentationsCompleted = True) Or
-            (Iteration = BreakPoint3 And CompletedThirdFeedback = False And
+            (Iteration = BreakPoint3 And CompletedBreak = False And
             TrialRepresentationsCompleted = True) Or
-            (Iteration = BreakPoint4 And CompletedThirdFeedback = False And
+            (Iteration = BreakPoint4 And CompletedBreak = False And
             TrialRepresentationsCompleted = True) Then
-            CompletedThirdFeedback = True
+            CompletedBreak = True
             MoveUpDownContinuePause("Break")
 
         Else
@@ -295,7 +295,7 @@ Partial Public Class StimulusWindow
         Next
 
         MoveUpDownContinuePause("BiofeedbackPrompt")
-        CompletedFourthFeedback = True
+        CompletedBiofeedbackPrompt = True
 
     End Sub
     Public Sub TurnOnOff_TrialFeedback_Image()
@@ -371,12 +371,12 @@ Partial Public Class StimulusWindow
     Public Sub ResetFeedbackSettings()
 
         CompletedResponseFeedback = False
-        CompletedFirstFeedback = False
-        CompletedSecondFeedback = False
-        CompletedThirdFeedback = False
-        CompletedFourthFeedback = False
-        CompletedFifthFeedback = False
-        CompletedSixthFeedback = False
+        CompletedKPFeedback = False
+        CompletedPause = False
+        CompletedBreak = False
+        CompletedBiofeedbackPrompt = False
+        CompletedLevelMove = False
+        CompletedModelPrompt = False
 
         If FirstTrial = True Then FirstTrial = False
 
@@ -447,38 +447,38 @@ Partial Public Class StimulusWindow
                 If GroupBiofeedbackPrompts = True Then
                     Dim TotalTrialsPerGroupedBlock As Integer
                     Dim NumberofBlocksPerGroupedBlock As Integer
-                    Dim z As Integer
-                    Dim Z2 As Integer
+                    Dim CandidateTrial As Integer
+                    Dim RemoveIndex As Integer
                     Dim i As Integer
 
                     TotalTrialsPerGroupedBlock = NumberOfConsecutiveBlocks * BlockSize
                     NumberofBlocksPerGroupedBlock = (TotalTrials_Session / TotalTrialsPerGroupedBlock)
                     BiofeedbackPromptFreqPercentage = (BiofeedbackPrompt / NumberofBlocksPerGroupedBlock) * 100
-                    z = 1
+                    CandidateTrial = 1
                     ' Candidate trials are 1 and then each multiple of the group size. A group
                     ' size of 30 with 120 session trials gives 4 groups: 1, 30, 60 and 90. Random
                     ' removal then leaves NumberofBiofeedbackPrompts of them, and nothing is
                     ' removed when that count reaches the group count. For example, 2 prompts over
                     ' 4 groups gives a percentage of 50.
                     For i = 1 To NumberofBlocksPerGroupedBlock
-                        BioFeedbackPromptList.Add(z)
-                        If z = 1 Then
-                            z = TotalTrialsPerGroupedBlock
+                        BioFeedbackPromptList.Add(CandidateTrial)
+                        If CandidateTrial = 1 Then
+                            CandidateTrial = TotalTrialsPerGroupedBlock
                         Else
-                            z = z + TotalTrialsPerGroupedBlock
+                            CandidateTrial = CandidateTrial + TotalTrialsPerGroupedBlock
                         End If
                     Next
                     Dim rand As New Random()
 
                     For i = 1 To NumberofBlocksPerGroupedBlock - NumberofBiofeedbackPrompts
-                        Z2 = rand.Next(0, BioFeedbackPromptList.Count)
-                        BioFeedbackPromptList.RemoveAt(Z2)
+                        RemoveIndex = rand.Next(0, BioFeedbackPromptList.Count)
+                        BioFeedbackPromptList.RemoveAt(RemoveIndex)
                     Next
 
                 ElseIf GroupBiofeedbackPrompts = False Then
                     Dim TotalBlocksPerSession As Integer
-                    Dim z As Integer
-                    Dim Z2 As Integer
+                    Dim CandidateTrial As Integer
+                    Dim RemoveIndex As Integer
                     Dim i As Integer
 
                     TotalBlocksPerSession = (TotalTrials_Session / BlockSize)
@@ -486,20 +486,20 @@ Partial Public Class StimulusWindow
                     BiofeedbackPromptFreqPercentage = (BiofeedbackPrompt / TotalBlocksPerSession) * 100
                     ' This works like the grouped case but per single block: 100 trials with
                     ' BlockSize 10 gives 1, 10, 20 and so on up to 90.
-                    z = 1
+                    CandidateTrial = 1
                     For i = 1 To TotalBlocksPerSession
-                        BioFeedbackPromptList.Add(z)
-                        If z = 1 Then
-                            z = BlockSize
+                        BioFeedbackPromptList.Add(CandidateTrial)
+                        If CandidateTrial = 1 Then
+                            CandidateTrial = BlockSize
                         Else
-                            z = z + BlockSize
+                            CandidateTrial = CandidateTrial + BlockSize
                         End If
                     Next
                     Dim rand As New Random()
 
                     For i = 1 To TotalBlocksPerSession - NumberofBiofeedbackPrompts
-                        Z2 = rand.Next(0, BioFeedbackPromptList.Count)
-                        BioFeedbackPromptList.RemoveAt(Z2)
+                        RemoveIndex = rand.Next(0, BioFeedbackPromptList.Count)
+                        BioFeedbackPromptList.RemoveAt(RemoveIndex)
                     Next
                 End If
                 ' The image for trial 1 is loaded but left hidden. The ON message is used only
@@ -691,7 +691,7 @@ Partial Public Class StimulusWindow
 
             Dim rand As New Random()
 
-            If KRFeedback = "FREQ" And KRFeedbackFeedbackFreq <> -1 Then
+            If KRFeedback = "FREQ" And KRFeedbackFreq <> -1 Then
                 Dim ranK_Freq_KRFeedback As Integer = StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1)("FREQ_KRFeedback")
                 ' Trials already chosen for KP feedback are dropped here, so KR is not scheduled
                 ' on a KP trial. RandomizeKPFeedbacks has to run first for this to hold.
@@ -724,7 +724,7 @@ Partial Public Class StimulusWindow
 
                 Next
 
-            ElseIf KRFeedback = "FREQ" And KRFeedbackFeedbackFreq = "-1" Then
+            ElseIf KRFeedback = "FREQ" And KRFeedbackFreq = "-1" Then
                 Dim ranK_Freq_KRFeedback As Integer = StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1)("FREQ_KRFeedback")
 
                 If Iteration > 0 Then

@@ -62,7 +62,7 @@ Partial Public Class StimulusWindow
     Dim StimuliLevelsDataSet As New DataSet
     Dim StimuliLevelDescriptivesDataSet As New DataSet
     Dim PromptList As New List(Of String)
-    Dim CSV2 As New CSV
+    Dim CSV As New CSV
     ''' <summary>
     ''' The running program, so that Application.X reads its members.
     ''' </summary>
@@ -169,7 +169,7 @@ Partial Public Class StimulusWindow
 
     Public Sub ChooseWords(ByVal Syllables As String, ByVal Complexity As String, ByRef DSet1 As DataSet, ByRef WordsDset As DataSet)
         DSet1.Tables(0).Rows.Clear()
-        Dim HH As Integer = 0
+        Dim RowIndex As Integer = 0
         For i = 0 To WordsDset.Tables(0).Rows.Count - 1
             Dim SylsTemp As String = WordsDset.Tables(0).Rows(i)("Length")
             Dim CompTemp As String = WordsDset.Tables(0).Rows(i)("Complexity")
@@ -179,14 +179,14 @@ Partial Public Class StimulusWindow
                 ' rows with an empty Target also pass.
                 If TargetTemp = RType1 Or TargetTemp = RType2 Or TargetTemp = RType3 Or TargetTemp = RType4 Or TargetTemp = RType5 Or TargetTemp = RType6 Or TargetTemp = RType7 Or TargetTemp = RType8 Or TargetTemp = RType9 Or TargetTemp = RType10 Or TargetTemp = RType11 Or TargetTemp = RType12 Then
                     Application.AddRows(DSet1, 0)  'Add new row into target set
-                    For JJ = 0 To WordsDset.Tables(0).Columns.Count - 1
+                    For ColIndex = 0 To WordsDset.Tables(0).Columns.Count - 1
                         ' Values are copied by column position, so DSet1 needs the same column
                         ' order as WordsDset and at least as many columns.
-                        DSet1.Tables(0).Rows(HH)(JJ) = WordsDset.Tables(0).Rows(i)(JJ)
+                        DSet1.Tables(0).Rows(RowIndex)(ColIndex) = WordsDset.Tables(0).Rows(i)(ColIndex)
                     Next
 
-                    ' DSet1 was cleared first, so HH is always the index of the row just added.
-                    HH += 1
+                    ' DSet1 was cleared first, so RowIndex is always the index of the row just added.
+                    RowIndex += 1
                 End If
             End If
         Next
@@ -195,7 +195,7 @@ Partial Public Class StimulusWindow
     End Sub
     Public Sub ChoosebyRTypeOnly(ByRef DSet1 As DataSet, ByRef WordsDset As DataSet, ByVal ExcludeSyllable As Boolean)
         DSet1.Tables(0).Rows.Clear()
-        Dim HH As Integer = 0
+        Dim RowIndex As Integer = 0
         For i = 0 To WordsDset.Tables(0).Rows.Count - 1
             Dim TargetTemp As String = WordsDset.Tables(0).Rows(i)("Target")
             Dim CompTemp As String = WordsDset.Tables(0).Rows(i)("Complexity")
@@ -204,11 +204,11 @@ Partial Public Class StimulusWindow
                 If CompTemp <> "syllable" And CompTemp <> "nonword" Then
                     If TargetTemp = RType1 Or TargetTemp = RType2 Or TargetTemp = RType3 Or TargetTemp = RType4 Or TargetTemp = RType5 Or TargetTemp = RType6 Or TargetTemp = RType7 Or TargetTemp = RType8 Or TargetTemp = RType9 Or TargetTemp = RType10 Or TargetTemp = RType11 Or TargetTemp = RType12 Then
                         Application.AddRows(DSet1, 0)  'Add new row into target set
-                        For JJ = 0 To WordsDset.Tables(0).Columns.Count - 1
-                            DSet1.Tables(0).Rows(HH)(JJ) = WordsDset.Tables(0).Rows(i)(JJ)
+                        For ColIndex = 0 To WordsDset.Tables(0).Columns.Count - 1
+                            DSet1.Tables(0).Rows(RowIndex)(ColIndex) = WordsDset.Tables(0).Rows(i)(ColIndex)
                         Next
 
-                        HH += 1
+                        RowIndex += 1
                     End If
                 End If
 
@@ -216,11 +216,11 @@ Partial Public Class StimulusWindow
 
                 If TargetTemp = RType1 Or TargetTemp = RType2 Or TargetTemp = RType3 Or TargetTemp = RType4 Or TargetTemp = RType5 Or TargetTemp = RType6 Or TargetTemp = RType7 Or TargetTemp = RType8 Or TargetTemp = RType9 Or TargetTemp = RType10 Or TargetTemp = RType11 Or TargetTemp = RType12 Then
                     Application.AddRows(DSet1, 0)  'Add new row into target set
-                    For JJ = 0 To WordsDset.Tables(0).Columns.Count - 1
-                        DSet1.Tables(0).Rows(HH)(JJ) = WordsDset.Tables(0).Rows(i)(JJ)
+                    For ColIndex = 0 To WordsDset.Tables(0).Columns.Count - 1
+                        DSet1.Tables(0).Rows(RowIndex)(ColIndex) = WordsDset.Tables(0).Rows(i)(ColIndex)
                     Next
 
-                    HH += 1
+                    RowIndex += 1
                 End If
             End If
 
@@ -321,7 +321,7 @@ Partial Public Class StimulusWindow
 
             Next
             OutputfileCustom = Application.ProfilesFolder & ProfileName & "\" & OutputfileCustom & " - " & CurrentDateTimeFile
-            CSV2.DataTable2CSV(CustomDataSet.Tables(0), OutputfileCustom)
+            CSV.DataTable2CSV(CustomDataSet.Tables(0), OutputfileCustom)
 
         End If
     End Sub
@@ -331,7 +331,7 @@ Partial Public Class StimulusWindow
         Output = Application.ProfilesFolder & ProfileName & "\" & SessionType & " "
 
         Output = Output & " - " & CurrentDateTimeFile
-        CSV2.DataTable2CSV(Application.OutputDataSet.Tables.Item(0), Output)
+        CSV.DataTable2CSV(Application.OutputDataSet.Tables.Item(0), Output)
 
     End Sub
 
@@ -342,7 +342,7 @@ Partial Public Class StimulusWindow
 
         Dim OutputTotal2 As String = Application.ProfilesFolder & ProfileName & Application.CurrentResults
         If My.Computer.FileSystem.FileExists(OutputTotal2) Then
-            CSV2.ReadCSVintoDataset(OutputTotal2, TempDataSet, 0)
+            CSV.ReadCSVintoDataset(OutputTotal2, TempDataSet, 0)
             ' Older cumulative files carry the misspelled header. Renaming it before the merge
             ' lets session values copied by column name land in the same column instead of failing
             ' on a name mismatch.
@@ -367,10 +367,10 @@ Partial Public Class StimulusWindow
                     J += 1
                 Next
             End If
-            CSV2.DataTable2CSV(TempDataSet.Tables.Item(0), OutputTotal)
+            CSV.DataTable2CSV(TempDataSet.Tables.Item(0), OutputTotal)
 
         Else
-            CSV2.DataTable2CSV(Application.OutputDataSet.Tables.Item(0), OutputTotal)
+            CSV.DataTable2CSV(Application.OutputDataSet.Tables.Item(0), OutputTotal)
         End If
 
     End Sub

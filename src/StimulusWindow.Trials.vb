@@ -8,14 +8,14 @@ Imports System.Windows.Media.TextFormatting
 Partial Public Class StimulusWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents Timer1 As New System.Windows.Threading.DispatcherTimer
+    Friend WithEvents ISITimer As New System.Windows.Threading.DispatcherTimer
 
     Friend WithEvents FlashTimer As New System.Windows.Threading.DispatcherTimer
 
     Friend WithEvents FlashStopWatch As New System.Diagnostics.Stopwatch
 
     'Define Variables
-    Dim StopWtch As New Stopwatch
+    Dim ResponseStopWatch As New Stopwatch
     Dim CurrentDate As String
     Dim CurrentTime As String
     Dim CurrentSentenceRow As Integer
@@ -30,7 +30,7 @@ Partial Public Class StimulusWindow
     Dim Self_Eval_Response As String
     Dim TonePresented As String
     Dim StartofBlock As Integer
-    Dim Height As String
+    Dim SubjectHeight As String
     Dim Subject As String
     Dim SimulatedRunTF As Boolean
     Dim Representations As Integer
@@ -152,31 +152,31 @@ Partial Public Class StimulusWindow
                 'AddRows
 
                 If BioFeedbackPromptList.Count > 0 Then
-                    Dim specialbreak As Boolean = False
+                    Dim ToneTrialFound As Boolean = False
                     Dim DuplicatesFound As Boolean = False
                     ' The loop ends only once it draws a trial that is not in
                     ' BioFeedbackPromptList, so the tone never falls on a biofeedback-prompt
                     ' trial.
-                    While specialbreak = False
+                    While ToneTrialFound = False
                         DuplicatesFound = False
                         ' Random.Next excludes its upper bound, so the draw covers the BlockSize
                         ' trials from i. For example, i = 11 and BlockSize = 10 give trials 11 to
                         ' 20.
-                        Dim PureronePresentTrial As Integer = rdm.Next(i, i + BlockSize)
+                        Dim ToneTrial As Integer = rdm.Next(i, i + BlockSize)
                         For Each item As Integer In BioFeedbackPromptList
-                            If item = PureronePresentTrial Then
+                            If item = ToneTrial Then
                                 DuplicatesFound = True
                                 Exit For
                             End If
                         Next
                         If DuplicatesFound = False Then
-                            PureToneList_Random.Add(PureronePresentTrial)
-                            specialbreak = True
+                            PureToneList_Random.Add(ToneTrial)
+                            ToneTrialFound = True
                         End If
                     End While
                 Else
-                    Dim PureronePresentTrial As Integer = rdm.Next(i, i + BlockSize)
-                    PureToneList_Random.Add(PureronePresentTrial)
+                    Dim ToneTrial As Integer = rdm.Next(i, i + BlockSize)
+                    PureToneList_Random.Add(ToneTrial)
                 End If
             End If 'PureToneTrial = 99
         End If 'Puretonetrial<>0
@@ -185,24 +185,24 @@ Partial Public Class StimulusWindow
         'Occurs after an experimental block
         'Purposely allows the prompt to show "Pause" "No Pause" "Stop" "Incorrect if need be
         If PauseafterBlockPrompt <> Nothing Then
-            Dim Count1 As Integer = 0
-            Dim CountBreak As Integer = 0
+            Dim StartIndex As Integer = 0
+            Dim Counter As Integer = 0
 
             ' This splits on ';'. For example, "Pause;Stop" adds "Pause" and then "Stop". A
             ' trailing ';' adds no empty item. Entries are appended to the list and never cleared
             ' here.
             For Each c As Char In PauseafterBlockPrompt
                 If c = ";" Then
-                    Dim newobj As String = PauseafterBlockPrompt.Substring(Count1, CountBreak - (Count1))
-                    MotivatorFeedbackPromptList.Add(newobj)
-                    Count1 = CountBreak + 1
-                ElseIf CountBreak + 1 = Len(PauseafterBlockPrompt) Then
+                    Dim Prompt As String = PauseafterBlockPrompt.Substring(StartIndex, Counter - (StartIndex))
+                    MotivatorFeedbackPromptList.Add(Prompt)
+                    StartIndex = Counter + 1
+                ElseIf Counter + 1 = Len(PauseafterBlockPrompt) Then
                     ' This takes the final segment, which has no ';' after it. The length is one
                     ' more than in the ';' branch because it includes the last character.
-                    Dim newobj As String = PauseafterBlockPrompt.Substring(Count1, CountBreak - (Count1 - 1))
-                    MotivatorFeedbackPromptList.Add(newobj)
+                    Dim Prompt As String = PauseafterBlockPrompt.Substring(StartIndex, Counter - (StartIndex - 1))
+                    MotivatorFeedbackPromptList.Add(Prompt)
                 End If
-                CountBreak = CountBreak + 1
+                Counter = Counter + 1
             Next
         End If
 
@@ -319,9 +319,9 @@ Partial Public Class StimulusWindow
         Dim OrderNextSession As String
         ' Accuracy at this point is the last running total written by WriteData.
         DetermineOrderForNextSession(OrderNextSession)
-        Dim Percentage As String
-        DetermineAccuracy(Percentage)
-        MoveUpDownContinuePause(Percentage)
+        Dim MoveDownUpCont As String
+        DetermineAccuracy(MoveDownUpCont)
+        MoveUpDownContinuePause(MoveDownUpCont)
         Label_Trial.Content = ""
         DG1.Visibility = Visibility.Hidden
         DGTest.Visibility = Visibility.Hidden
@@ -417,7 +417,7 @@ Partial Public Class StimulusWindow
         DSet.Tables(0).Rows(RowNumber).Item(My.Application.ColTarget) = Target
         DSet.Tables(0).Rows(RowNumber).Item(My.Application.ColSubCategory) = Subcategory
         DSet.Tables(0).Rows(RowNumber).Item(My.Application.ColImage) = ImageLoc
-        DSet.Tables(0).Rows(RowNumber).Item(My.Application.ColClincianPrompt) = ClinicianPrompt
+        DSet.Tables(0).Rows(RowNumber).Item(My.Application.ColClinicianPrompt) = ClinicianPrompt
         DSet.Tables(0).Rows(RowNumber).Item(My.Application.ColTrial) = Iteration
         ' A re-presented trial logs the combined response from all presentations instead of the
         ' last single response.
@@ -479,7 +479,7 @@ Partial Public Class StimulusWindow
         DSet.Tables(0).Rows(RowNumber).Item(My.Application.Col_BiofeedbackPromptFreq) = Math.Truncate(BiofeedbackPromptFreqPercentage)
         DSet.Tables(0).Rows(RowNumber).Item(My.Application.Col_TonePresented) = TonePresented
         DSet.Tables(0).Rows(RowNumber).Item(My.Application.Col_TimeofResponse) = TimeElapsed
-        DSet.Tables(0).Rows(RowNumber).Item(My.Application.Col_Height) = Height
+        DSet.Tables(0).Rows(RowNumber).Item(My.Application.Col_Height) = SubjectHeight
         DSet.Tables(0).Rows(RowNumber).Item(My.Application.Col_Version) = My.Application.Info.Version.ToString
         DataWritten = True
         DSet.AcceptChanges()
@@ -493,14 +493,14 @@ Partial Public Class StimulusWindow
         TextBlock_Word.Text = ""
         ' With PersistentStimuli the picture stays on screen through the blank.
         If PersistentStimuli = False Then Image1.Source = Nothing
-        Timer1.Start()
+        ISITimer.Start()
     End Sub
     Public Sub RecordTime()
         ' Reset also stops the stopwatch, so later calls keep ResponseTime unchanged until it is
         ' restarted.
-        If StopWtch.IsRunning Then
-            ResponseTime = StopWtch.ElapsedMilliseconds
-            StopWtch.Reset()
+        If ResponseStopWatch.IsRunning Then
+            ResponseTime = ResponseStopWatch.ElapsedMilliseconds
+            ResponseStopWatch.Reset()
         End If
     End Sub
 End Class

@@ -158,20 +158,20 @@ Partial Public Class StimulusWindow
         End If
         System.Windows.Forms.Cursor.Show()
 
-        Dim Response
+        Dim ExitAnswer
         If Trials_WarningMSG <> 0 Then
             If Iteration < Trials_WarningMSG Then
-                Response = System.Windows.Forms.MessageBox.Show("You have not yet completed " & Trials_WarningMSG & " trials." & ControlChars.NewLine + " Are you sure you want to exit?", "Exit?", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question)
+                ExitAnswer = System.Windows.Forms.MessageBox.Show("You have not yet completed " & Trials_WarningMSG & " trials." & ControlChars.NewLine + " Are you sure you want to exit?", "Exit?", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question)
             Else  'IF Iteration >= Trials_WarningMSG 'Allow for skipped tests as data present in array
-                Response = System.Windows.Forms.MessageBox.Show("Are you sure that you want to exit?", "Exit?", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question)
+                ExitAnswer = System.Windows.Forms.MessageBox.Show("Are you sure that you want to exit?", "Exit?", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question)
             End If
         Else  'IF TRIALS_WARNING = 0
-            Response = System.Windows.Forms.MessageBox.Show("Are you sure that you want to exit?", "Exit?", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question)
+            ExitAnswer = System.Windows.Forms.MessageBox.Show("Are you sure that you want to exit?", "Exit?", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question)
         End If
 
-        If Response = MessageBoxResult.Yes Then
-            Dim DialogResult As System.Windows.Forms.DialogResult = System.Windows.Forms.MessageBox.Show("Do you want to write to the client results file?", "Write Data?", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question)
-            If DialogResult = System.Windows.Forms.DialogResult.Yes Then
+        If ExitAnswer = MessageBoxResult.Yes Then
+            Dim WriteAnswer As System.Windows.Forms.DialogResult = System.Windows.Forms.MessageBox.Show("Do you want to write to the client results file?", "Write Data?", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question)
+            If WriteAnswer = System.Windows.Forms.DialogResult.Yes Then
                 If Iteration > 0 Then
                     If DataWritten = False Then
                         My.Application.OutputDataSet.Tables(0).Rows.RemoveAt(Iteration - 1)
@@ -180,7 +180,7 @@ Partial Public Class StimulusWindow
                 OutputData()
             End If
 
-        ElseIf Response = MessageBoxResult.No Then
+        ElseIf ExitAnswer = MessageBoxResult.No Then
             Try
                 If My.Settings.FullScreen = True Then
                     System.Windows.Forms.Cursor.Hide()

@@ -19,7 +19,7 @@ Partial Public Class StimulusWindow
         Dim NumberofTargetsinThisLevel As Integer = StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1).Item("NumTargets")
 
         'Import the word list file into the data set
-        CSV2.ReadCSVintoDataset(WordlistFile_Profile, wordListFile_ProfileDataSet, 0)
+        CSV.ReadCSVintoDataset(WordlistFile_Profile, wordListFile_ProfileDataSet, 0)
 
         'ASSUMES NUMBER OF COMPLEXITIES IS THE SAME WITHIN CATEGORIES
         'SELECT CATEOGRIS AND WORDS THAT INCLUDE THE TARGET COMPLEXITY
@@ -290,7 +290,7 @@ Partial Public Class StimulusWindow
 
     End Sub
 
-    Public Sub RandomizerRandomBlocked(ByVal DSet1 As DataSet, ByVal NumberofBlocks As Integer, ByVal BlockSizse As Integer)
+    Public Sub RandomizerRandomBlocked(ByVal DSet1 As DataSet, ByVal NumberofBlocks As Integer, ByVal BlockSize As Integer)
 
         '-Randomizer 3 - Random Blocked
         '    'target words are presented in random order in blocks. 
@@ -833,7 +833,7 @@ Partial Public Class StimulusWindow
 
                 Dim colval As String = Obj
 
-                Dim currentlogo As Integer = 0
+                Dim CountofType As Integer = 0
 
                 For j = 0 To DTable.Rows.Count - 1
 
@@ -842,7 +842,7 @@ Partial Public Class StimulusWindow
                     ' Each type takes at most wordsPerType rows, first in sorted order. With
                     ' TotalWords 10, 6 back and 2 front words give 5 back and 2 front. Values
                     ' other than the three labels are dropped.
-                    If ColValDRow = colval And currentlogo < wordsPerType Then
+                    If ColValDRow = colval And CountofType < wordsPerType Then
 
                         NewDataTable.Rows.Add()
                         'now add all the rows that match 
@@ -854,7 +854,7 @@ Partial Public Class StimulusWindow
                         Next
 
                         CurrentCount = CurrentCount + 1
-                        currentlogo = currentlogo + 1
+                        CountofType = CountofType + 1
 
                     End If
 

@@ -50,8 +50,8 @@ Partial Public Class StimulusWindow
 
     Private Sub StimulusWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Dim SessionFolder As String = My.Application.AppDataPath & SessionType & "\"
-        CSV2.ReadCSVintoDataset(SessionFolder & My.Application.LevelsFile, StimuliLevelsDataSet, 0)
-        CSV2.ReadCSVintoDataset(SessionFolder & My.Application.LevelDescriptivesFile, StimuliLevelDescriptivesDataSet, 0)
+        CSV.ReadCSVintoDataset(SessionFolder & My.Application.LevelsFile, StimuliLevelsDataSet, 0)
+        CSV.ReadCSVintoDataset(SessionFolder & My.Application.LevelDescriptivesFile, StimuliLevelDescriptivesDataSet, 0)
         ' SetupStimuli branches on ProbeTF before RetrieveSessionTypeInfo reads the rest.
         My.Application.GetinfoFromSessionTypesFile("Short Name", SessionType, "Probe Type", ProbeType)
         ProbeTF = ProbeType <> Nothing
@@ -72,7 +72,7 @@ Partial Public Class StimulusWindow
         My.Application.DateStampString(CurrentDate)
         My.Application.TimeStampString(CurrentTime)
         My.Application.TimeStampFile(CurrentDateTimeFile)
-        Timer1.Interval = TimeSpan.FromMilliseconds(CDbl(My.Settings.ISI))
+        ISITimer.Interval = TimeSpan.FromMilliseconds(CDbl(My.Settings.ISI))
         FlashTimer.Interval = TimeSpan.FromMilliseconds(10)
         BreakTimer.Interval = TimeSpan.FromSeconds(1)
         SessionTimer.Interval = TimeSpan.FromSeconds(1)
@@ -85,7 +85,7 @@ Partial Public Class StimulusWindow
             Info.Owner = Me
             Info.ShowDialog()
             Subject = My.Application.Subject
-            Height = My.Application.Height
+            SubjectHeight = My.Application.Height
         End If
         If My.Settings.FullScreen Then
             WindowStyle = System.Windows.WindowStyle.None
@@ -120,7 +120,7 @@ Partial Public Class StimulusWindow
         Dim ResultsFile As String = My.Application.ProfilesFolder & ProfileName & My.Application.CurrentResults
         If My.Computer.FileSystem.FileExists(ResultsFile) = False Then Exit Sub
 
-        CSV2.ReadCSVintoDataset(ResultsFile, TempDataSet, 0)
+        CSV.ReadCSVintoDataset(ResultsFile, TempDataSet, 0)
         Dim PreviousSession As Boolean = False
         For Each Row As DataRow In TempDataSet.Tables(0).Rows
             OverallSessionNumber = Math.Max(OverallSessionNumber, CInt(Val(Row(My.Application.ColOverallSessionNumber).ToString)))
@@ -155,7 +155,7 @@ Partial Public Class StimulusWindow
     ''' <summary>
     ''' Shows the trial that Advance set up, once the ISI blank of ChangeLabel has passed.
     ''' </summary>
-    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
+    Private Sub ISITimer_Tick(sender As Object, e As EventArgs) Handles ISITimer.Tick
         Dim StimulusRow As DataRow = StimulusDataSet.Tables(0).Rows(StimulusWordRowNumber - 1)
         Word = StimulusRow(My.Application.ColWord).ToString
         Consonantal = StimulusRow(My.Application.ColCV).ToString
@@ -166,7 +166,7 @@ Partial Public Class StimulusWindow
         Target = StimulusRow(My.Application.ColTarget).ToString
         Subcategory = StimulusRow(My.Application.ColSubCategory).ToString
         ImageLoc = StimulusRow(My.Application.ColImage).ToString
-        ClinicianPrompt = StimulusRow(My.Application.ColClincianPrompt).ToString
+        ClinicianPrompt = StimulusRow(My.Application.ColClinicianPrompt).ToString
 
         Dim Type_Multilevel As String = Nothing
         My.Application.GetinfoFromLevelsDataSet(StimuliLevelsDataSet, "Level", CurrentLevel, "Type", Type_Multilevel)
@@ -187,8 +187,8 @@ Partial Public Class StimulusWindow
         End If
         TurnOnOff_TrialFeedback_Image()
         ChangeNumberLabel(CStr(StimulusWordRowNumber))
-        StopWtch.Start()
-        Timer1.Stop()
+        ResponseStopWatch.Start()
+        ISITimer.Stop()
     End Sub
 
     Private Sub FlashTimer_Tick(sender As Object, e As EventArgs) Handles FlashTimer.Tick
@@ -235,7 +235,7 @@ Partial Public Class StimulusWindow
     'Helper
     Sub SetupsDataSets()
         ' The path depends on SessionType, so it must be set before this runs.
-        Call CSV2.ReadCSVintoDataset(My.Application.AppDataPath & SessionType & "\" & My.Application.WordlistFile, My.Application.WordsDataSet, 0)
+        Call CSV.ReadCSVintoDataset(My.Application.AppDataPath & SessionType & "\" & My.Application.WordlistFile, My.Application.WordsDataSet, 0)
         My.Application.FormatDataSet(My.Application.OutputDataSet)
 
         My.Application.CreateDataTable(StimulusDataSet)
@@ -271,14 +271,14 @@ Partial Public Class StimulusWindow
     End Sub
     'Helper
     Sub PopulateDataSets()
-        Dim isBlocked As Boolean
+        Dim SortBackness As Boolean
         My.Application.GetFreqModeCompLevelNumbers(CurrentLevel, FrequencyLevelNo, ModeLevelNo, ComplexityLevelNo, StimuliLevelsDataSet)
 
         ' Only these two session types pass True as SortBackness to every selection below.
         If SessionType = "Alvino Biofeedback" Or SessionType = "Alvino Traditional" Then
-            isBlocked = True
+            SortBackness = True
         Else
-            isBlocked = False
+            SortBackness = False
         End If
 
 
@@ -286,22 +286,22 @@ Partial Public Class StimulusWindow
         ' CurrentLevel is 1-based, so level 1 reads row 0; a level of 0 or one above the row count
         ' throws here.
         If StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1).Item("Complexity_Type") <> "all" Then
-            Call RandomlySelectWordsForDataSet("1_syll", "nonword", SeedWordDataSetNonWord, My.Application.WordsDataSet, isBlocked)
-            Call RandomlySelectWordsForDataSet("1_syll", "syllable", SeedWordDataSetSyllableOnly, My.Application.WordsDataSet, isBlocked)
+            Call RandomlySelectWordsForDataSet("1_syll", "nonword", SeedWordDataSetNonWord, My.Application.WordsDataSet, SortBackness)
+            Call RandomlySelectWordsForDataSet("1_syll", "syllable", SeedWordDataSetSyllableOnly, My.Application.WordsDataSet, SortBackness)
 
-            Call RandomlySelectWordsForDataSet("1_syll", "simple", SeedWordDataSet1SylSimp, My.Application.WordsDataSet, isBlocked)
-            Call RandomlySelectWordsForDataSet("1_syll", "competing", SeedWordDataSet1SylComp, My.Application.WordsDataSet, isBlocked)
+            Call RandomlySelectWordsForDataSet("1_syll", "simple", SeedWordDataSet1SylSimp, My.Application.WordsDataSet, SortBackness)
+            Call RandomlySelectWordsForDataSet("1_syll", "competing", SeedWordDataSet1SylComp, My.Application.WordsDataSet, SortBackness)
 
-            Call RandomlySelectWordsForDataSet("2_syll", "simple", SeedWordDataSet2SylSimp, My.Application.WordsDataSet, isBlocked)
-            Call RandomlySelectWordsForDataSet("2_syll", "competing", SeedWordDataSet2SylComp, My.Application.WordsDataSet, isBlocked)
+            Call RandomlySelectWordsForDataSet("2_syll", "simple", SeedWordDataSet2SylSimp, My.Application.WordsDataSet, SortBackness)
+            Call RandomlySelectWordsForDataSet("2_syll", "competing", SeedWordDataSet2SylComp, My.Application.WordsDataSet, SortBackness)
 
-            Call RandomlySelectWordsForDataSetRTypeonly(SeedWordDataSetAll1, My.Application.WordsDataSet, isBlocked)
-            Call RandomlySelectWordsForDataSetRTypeonly(SeedWordDataSetAll2, My.Application.WordsDataSet, isBlocked)
-            Call RandomlySelectWordsForDataSetRTypeonly(SeedWordDataSetAll3, My.Application.WordsDataSet, isBlocked)
+            Call RandomlySelectWordsForDataSetRTypeonly(SeedWordDataSetAll1, My.Application.WordsDataSet, SortBackness)
+            Call RandomlySelectWordsForDataSetRTypeonly(SeedWordDataSetAll2, My.Application.WordsDataSet, SortBackness)
+            Call RandomlySelectWordsForDataSetRTypeonly(SeedWordDataSetAll3, My.Application.WordsDataSet, SortBackness)
         Else
             ' With complexity type "all" only SeedWordDataSetAll1 is filled; the other eight seed
             ' tables stay empty.
-            Call RandomlySelectWordsForDataSetRTypeonly_IncludeSyllables(SeedWordDataSetAll1, My.Application.WordsDataSet, isBlocked)
+            Call RandomlySelectWordsForDataSetRTypeonly_IncludeSyllables(SeedWordDataSetAll1, My.Application.WordsDataSet, SortBackness)
         End If
 
 
@@ -449,7 +449,7 @@ Partial Public Class StimulusWindow
         If ProbeTF = True Then
             ' Probe sessions load the word list file directly as the stimuli, skipping seed
             ' selection.
-            Call CSV2.ReadCSVintoDataset(My.Application.AppDataPath & SessionType & "\" & My.Application.WordlistFile, StimulusDataSet, 0)
+            Call CSV.ReadCSVintoDataset(My.Application.AppDataPath & SessionType & "\" & My.Application.WordlistFile, StimulusDataSet, 0)
             Call RetrieveSessionTypeInfo()
             ' Fully_Blocked keeps file order; RandomProbe is only consulted for other orders.
             If Session_Order = "Random_Blocked" Then
