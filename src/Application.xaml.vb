@@ -466,8 +466,6 @@ Class Application
         Name = Name.Remove(tmp - 4, 4)
     End Sub
     Public Sub AddExtension(ByRef Name As String)
-        Dim tmp As Integer
-        tmp = Name.Length
         Name = Name + Ext
     End Sub
     ''' <summary>
@@ -504,8 +502,8 @@ Class Application
         ' "". For example, CopyTo (Word, Response) matched to CopyFrom (Word, Target) ends as
         ' (Word, Target), with Word kept and Target "". Every column comes back as String.
         Dim TempDSet As New DataSet()
-        TempDSet.Reset()
         CreateDataTable(TempDSet)
+
         ' The temp table takes CopyTo's own columns so the positional copy below lines up.
         CopyDataTableColumnsOnly(CopyTo.Tables(0), TempDSet.Tables(0))
 
@@ -894,7 +892,6 @@ Class Application
     ''' </summary>
     Public Sub CopyRows(ByVal DESC As String, ByVal DESC2 As String, ByVal ColName As String, ByRef DTableRead As DataTable, ByRef DTableWrite As DataTable)
         Dim NumberOfRows As Integer = DTableRead.Rows.Count
-        Dim Rows As Integer = NumberOfRows - 1
 
         DTableWrite.Rows.Clear()
         CopyDataTableColumnsOnly(DTableRead, DTableWrite)

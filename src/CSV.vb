@@ -95,7 +95,6 @@ Public Class CSV
     'Adds Rows
     Public Sub AddRows(DSet As DataSet, TBL As Integer)
         Dim DRow As DataRow = DSet.Tables(TBL).NewRow
-        Dim y As Integer = DSet.Tables(TBL).Rows.Count
         DSet.Tables(TBL).Rows.Add(DRow)
     End Sub
     Public Sub DataTable2CSV(table As DataTable, filename As String)

@@ -31,7 +31,6 @@ Partial Public Class ErrorReport
         ' holds because both enums use the same value for Yes.
         If Answer = MsgBoxResult.Yes Then
             Try
-                Dim er As New ErrorReport
                 Dim ReturnMessage As String
 
                 ' Builds a form body with two url-encoded fields, Program and Msg. Msg carries the

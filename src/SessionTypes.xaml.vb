@@ -14,9 +14,6 @@ Partial Public Class SessionTypes
         ListboxSessionTypes.Items.Clear()
         ListboxValues.Items.Clear()
 
-        Dim di As IO.DirectoryInfo = New IO.DirectoryInfo(My.Application.AppDataPath)
-        Dim fi As IO.FileInfo
-
         For Each dr As DataRow In My.Application.SessionTypesDataset.Tables(0).Rows
             ' Long Name is the text matched later to find this row again, so the list order
             ' follows the table's row order.

@@ -520,8 +520,6 @@ Partial Public Class StimulusWindow
             End If
 
         ElseIf BiofeedbackPromptType = "Trial" Then
-            Dim good As Boolean
-            Dim TrialBiofeedbackPromptFreqPercentage As Integer
             Dim lowerrange As Integer
             Dim upperrange As Integer
             Dim BuffListCount As Integer
@@ -553,11 +551,9 @@ Partial Public Class StimulusWindow
             Next
 
         ElseIf BiofeedbackPromptType = "Trial_Non-Random" Then
-            Dim TrialBiofeedbackPromptFreqPercentage As Integer
             Dim lowerrange As Integer
             Dim TempBioFeedbackListCount As Integer
             Dim uppertemp As Integer
-            Dim n As Integer
 
             BiofeedbackPromptFreqPercentage = FeedbackFrequency
             BioFeedbackPromptList.Clear()
@@ -671,9 +667,6 @@ Partial Public Class StimulusWindow
             KRFeedbackList_Random.Clear()
             Dim KRFeedbackListRandomCount_Max As Integer
 
-
-            KRFeedbackList_Random.Clear()
-
             Dim lookaheadthreshold As Integer
 
             If Iteration > 0 Then
@@ -710,7 +703,8 @@ Partial Public Class StimulusWindow
                     Dim PureToneIteration As Integer
                     PureToneIteration = lookaheadthreshold + PureToneTrial - 1
                     If KRFeedbackList_Random.Contains(PureToneIteration) Then
-                        KRFeedbackList_Random.Remove(lookaheadthreshold + PureToneTrial - 1)
+                        KRFeedbackList_Random.Remove(PureToneIteration)
+
                     End If
                 End If
                 ' Random removal leaves FREQ_KRFeedback trials. For example, 10 candidates minus
@@ -718,8 +712,7 @@ Partial Public Class StimulusWindow
                 ' FREQ, nothing is removed.
                 KRFeedbackListRandomCount_Max = KRFeedbackList_Random.Count - ranK_Freq_KRFeedback
                 For i = 1 To KRFeedbackListRandomCount_Max
-                    Dim KRFeedbackListRandomCount As Integer = KRFeedbackList_Random.Count
-                    Dim z = rand.Next(0, KRFeedbackListRandomCount)
+                    Dim z = rand.Next(0, KRFeedbackList_Random.Count)
                     KRFeedbackList_Random.RemoveAt(z)
 
                 Next

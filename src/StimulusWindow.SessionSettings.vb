@@ -173,7 +173,6 @@ Partial Public Class StimulusWindow
 
         Dim RepopulateUp As Boolean
         Dim RepopulateUp_Text As String
-        Dim ProfilePath As String = My.Application.ProfilesFolder & ProfileName
         Dim PromptMSG As String
         Dim PressSpaceToContinueMsg As String = vbCrLf + "(" + "Press the Space key to continue" + ")"
         Dim StimuliLevelsDataSetLength As Integer = StimuliLevelsDataSet.Tables(0).Rows.Count
@@ -238,7 +237,6 @@ Partial Public Class StimulusWindow
             TypeofMSG = "Prompt"
             FirstTrial = True
         ElseIf MoveUpDownContinue = "Continue" Then
-            CurrentLevel = CurrentLevel
             RepopulateUp = False
             If CStr(StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1)(MoveUpDownContinue)) <> Nothing Then
                 PromptMSG = CStr(StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1)(MoveUpDownContinue)) + PressSpaceToContinueMsg
@@ -249,21 +247,18 @@ Partial Public Class StimulusWindow
             FirstTrial = True
 
         ElseIf MoveUpDownContinue = "KRFeedbackPause" Then
-            CurrentLevel = CurrentLevel
             RepopulateUp = False
             PromptMSG = KRFeedbackMSG + PressSpaceToContinueMsg
             TypeofMSG = "Prompt"
             FirstTrial = True
 
         ElseIf MoveUpDownContinue = "KPFeedbackPause" Then
-            CurrentLevel = CurrentLevel
             RepopulateUp = False
             PromptMSG = KPFeedbackMSG + PressSpaceToContinueMsg
             TypeofMSG = "Prompt"
             FirstTrial = True
 
         ElseIf MoveUpDownContinue = "Pause" Then
-            CurrentLevel = CurrentLevel
             RepopulateUp = False
             If MotivatorFeedbackPromptList.Count > 0 Then
                 Dim myRandom As New Random
@@ -278,7 +273,6 @@ Partial Public Class StimulusWindow
             FirstTrial = True
 
         ElseIf MoveUpDownContinue = "Break" Then
-            CurrentLevel = CurrentLevel
             RepopulateUp = False
             If BreakPrompt_2 <> Nothing Then
                 PromptMSG = BreakPrompt + vbCrLf + BreakPrompt_2 + PressSpaceToContinueMsg
@@ -303,14 +297,12 @@ Partial Public Class StimulusWindow
             FirstTrial = True
 
         ElseIf MoveUpDownContinue = "BiofeedbackPrompt" Then
-            CurrentLevel = CurrentLevel
             RepopulateUp = False
             ' This branch and Self_Eval leave FirstTrial unchanged.
             PromptMSG = BiofeedbackPromptMSG + PressSpaceToContinueMsg
             TypeofMSG = "Prompt"
 
         ElseIf MoveUpDownContinue = "Self_Eval" Then
-            CurrentLevel = CurrentLevel
             ' The self-evaluation message has no Space-key suffix, and TypeofMSG "Self_Eval" marks
             ' it for separate handling.
             PromptMSG = Self_EvalMSG

@@ -129,34 +129,34 @@ Partial Public Class StimulusWindow
             ' StimulusDataSet keeps whatever it held before. Type names match only in the listed
             ' spellings.
             If CurrentRowLV("Complexity") = ComplexityLevelNo Then
-                If CurrentRowLV("Complexity_Type") = "nonword" Then
+                If ComplexityType = "nonword" Then
                     StimulusDataSet = SeedWordDataSetNonWord
                     Exit For
-                ElseIf CurrentRowLV("Complexity_Type") = "syllable" Then
+                ElseIf ComplexityType = "syllable" Then
                     StimulusDataSet = SeedWordDataSetSyllableOnly
                     Exit For
-                ElseIf CurrentRowLV("Complexity_Type") = "1_syll simple" Or CurrentRowLV("Complexity_Type") = "1_Syll simple" Then
+                ElseIf ComplexityType = "1_syll simple" Or ComplexityType = "1_Syll simple" Then
                     StimulusDataSet = SeedWordDataSet1SylSimp
                     Exit For
-                ElseIf CurrentRowLV("Complexity_Type") = "1_syll competing" Or CurrentRowLV("Complexity_Type") = "1_Syll competing" Then
+                ElseIf ComplexityType = "1_syll competing" Or ComplexityType = "1_Syll competing" Then
                     StimulusDataSet = SeedWordDataSet1SylComp
                     Exit For
-                ElseIf CurrentRowLV("Complexity_Type") = "2_syll simple" Or CurrentRowLV("Complexity_Type") = "2_Syll simple" Then
+                ElseIf ComplexityType = "2_syll simple" Or ComplexityType = "2_Syll simple" Then
                     StimulusDataSet = SeedWordDataSet2SylSimp
                     Exit For
-                ElseIf CurrentRowLV("Complexity_Type") = "2_syll competing" Or CurrentRowLV("Complexity_Type") = "2_Syll competing" Then
+                ElseIf ComplexityType = "2_syll competing" Or ComplexityType = "2_Syll competing" Then
                     StimulusDataSet = SeedWordDataSet2SylComp
                     Exit For
-                ElseIf CurrentRowLV("Complexity_Type") = "phrase all" Then
+                ElseIf ComplexityType = "phrase all" Then
                     StimulusDataSet = SeedWordDataSetAll1
                     Exit For
-                ElseIf CurrentRowLV("Complexity_Type") = "sentence all" Or CurrentRowLV("Complexity_Type") = "sentence generated" Then
+                ElseIf ComplexityType = "sentence all" Or ComplexityType = "sentence generated" Then
                     StimulusDataSet = SeedWordDataSetAll2
                     Exit For
-                ElseIf CurrentRowLV("Complexity_Type") = "sentence_multiple all" Then
+                ElseIf ComplexityType = "sentence_multiple all" Then
                     StimulusDataSet = SeedWordDataSetAll3
                     Exit For
-                ElseIf CurrentRowLV("Complexity_Type") = "all" Then
+                ElseIf ComplexityType = "all" Then
                     StimulusDataSet = SeedWordDataSetAll1
                     Exit For
                 End If
@@ -327,8 +327,8 @@ Partial Public Class StimulusWindow
     End Sub
 
     Public Sub OutputCurrentSession()
-        Dim Output As String = ""
-        Output = Application.ProfilesFolder & ProfileName & "\" & SessionType & " "
+        Dim Output As String = Application.ProfilesFolder & ProfileName & "\" & SessionType & " "
+
 
         Output = Output & " - " & CurrentDateTimeFile
         CSV.DataTable2CSV(Application.OutputDataSet.Tables.Item(0), Output)
@@ -340,9 +340,8 @@ Partial Public Class StimulusWindow
         ' must begin with the separator for the file to land inside the profile folder.
         Dim OutputTotal As String = Application.ProfilesFolder & ProfileName & Application.CurrentResults
 
-        Dim OutputTotal2 As String = Application.ProfilesFolder & ProfileName & Application.CurrentResults
-        If My.Computer.FileSystem.FileExists(OutputTotal2) Then
-            CSV.ReadCSVintoDataset(OutputTotal2, TempDataSet, 0)
+        If My.Computer.FileSystem.FileExists(OutputTotal) Then
+            CSV.ReadCSVintoDataset(OutputTotal, TempDataSet, 0)
             ' Older cumulative files carry the misspelled header. Renaming it before the merge
             ' lets session values copied by column name land in the same column instead of failing
             ' on a name mismatch.

@@ -85,15 +85,11 @@ Partial Public Class StimulusWindow
                 'Purpose: to accomodate eventual KR/self-eval when each is only appearing once on it's own pair of trials per block of # iterations specified in blocksize.
                 'self_eval will appear inside the script with only 1 on 1 trial
                 RandomizeSelf_EvalSingleTrial()
-            ElseIf StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1)("Self_Eval") = "False" Or StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1)("Self_Eval") = "False" Then
+            ElseIf StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1)("Self_Eval") = "False" Then
                 'do nothing
             Else
                 SelfEvalPromptList.Clear()
                 Dim rdm As New Random
-                Dim StartTrial As Integer = Iteration
-                If StartTrial < 1 Then
-                    StartTrial = 1
-                End If
                 'AddRows
                 For i = 1 To TotalTrials_Session
                     SelfEvalPromptList.Add(i)
@@ -133,8 +129,8 @@ Partial Public Class StimulusWindow
         Dim rdm As New Random
         'AddRows
         Dim index As Integer = rdm.Next(0, KRFeedbackList_Random.Count)
-        Dim selfeval = KRFeedbackList_Random.Item(index)
-        SelfEvalPromptList.Add(selfeval)
+        SelfEvalPromptList.Add(KRFeedbackList_Random.Item(index))
+
     End Sub
     Public Sub RandomizePuretone()
         If PureToneTrial <> 0 Then

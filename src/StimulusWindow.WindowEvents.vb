@@ -23,13 +23,12 @@ Partial Public Class StimulusWindow
         'Font sizes of buttons are set by styles, and positions are set to deltas.
         If Me.ActualHeight = 0.0 Then Exit Sub
         If InitialHeight = -99 Then InitialHeight = CInt(ActualHeight)
-        If Me.ActualHeight = 0.0 Then Exit Sub
 
         Dim ChangeFactor As Decimal = CDec((Me.ActualHeight) / (InitialHeight))
         If CDbl(ChangeFactor) > 0.5 Then
             Dim TextBlockWordFontSize As Integer = CInt(New Decimal(60) * ChangeFactor)
             Dim LabelAuxMSGFontSize As Integer = CInt(New Decimal(36) * ChangeFactor)
-            Math.Truncate(New Decimal(TextBlockWordFontSize))
+
 
             TextBlock_Word.FontSize = TextBlockWordFontSize
             Label_Aux_MSG.FontSize = LabelAuxMSGFontSize

@@ -178,11 +178,10 @@ Partial Public Class StimulusWindow
         'ensure that we have at least one of each phoneme
 
         Dim DT_Stimulus_Repeats As DataTable = New DataTable
-        DT_Stimulus_Repeats.Clear()
 
         My.Application.CopyDataTableColumnsOnly(DT1, DT_Stimulus_Repeats)
         Dim listofTargets As New List(Of String)
-        listofTargets.Clear()
+
         Dim LastTarget As String
         Dim ItemExists As Boolean = False
         ' Collects distinct targets in order of first appearance; the output groups every copy of
@@ -441,7 +440,6 @@ Partial Public Class StimulusWindow
     Public Sub CopyDataTableMultipleTimes(ByRef CopyFrom As DataTable, ByRef CopyTo As DataTable, ByVal NumberofCopies As Integer)
         'Copies Table CopyFrom to CopyTo
         CopyTo.Rows.Clear()
-        Dim CopyFromRowNo As Integer = 0
         For Each dr As DataRow In CopyFrom.Rows
             ' Copies sit next to each other, so rows A, B with 2 copies give A, A, B, B.
             For i = 1 To NumberofCopies
@@ -495,8 +493,6 @@ Partial Public Class StimulusWindow
 
             Next
 
-        Else
-
         End If
 
     End Sub
@@ -510,7 +506,6 @@ Partial Public Class StimulusWindow
         My.Application.CopyDataTableColumnsOnly(DT, DT_Temp)
 
         Dim CategoryList = New List(Of String)
-        CategoryList.Clear()
 
         'STEP 1: Get the Categories from the table in order.
         For Each DRow As DataRow In DT.Rows
@@ -589,7 +584,6 @@ Partial Public Class StimulusWindow
         My.Application.CopyDataTableColumnsOnly(DT, DT_Temp)
 
         Dim CategoryList = New List(Of String)
-        CategoryList.Clear()
 
         'STEP 1: Get the Categories from the table in order.
         For Each DRow As DataRow In DT.Rows
@@ -740,10 +734,6 @@ Partial Public Class StimulusWindow
                         Case 1
                             Feature = "."
                     End Select
-                Else
-                    ' Reuses the mark from an earlier call, so Feature must stay in the field
-                    ' between iterations of a block.
-                    Feature = Feature
                 End If
             Else
                 Feature = ""
@@ -823,7 +813,6 @@ Partial Public Class StimulusWindow
         ' 3, and 5 over 2 gives 2. With no labelled rows nothing is taken, so the count then only
         ' has to avoid a division by 0.
         Dim wordsPerType As Integer = CType(My.Settings.TotalWords / CDbl(Math.Max(numtypes, 1)), Integer)
-        Math.Round(wordsPerType)
 
         Dim CurrentCount As Integer = 0
 
