@@ -14,8 +14,6 @@ Partial Public Class StimulusWindow
     Dim TotalWords_Session As Integer
     Dim NumberOfConsecutiveBlocks As Integer
 
-    'recalculate point
-
     Dim PauseafterBlockPoint As Integer
     Dim KRFeedbackFreq As Integer
     Dim KPFeedbackPoint As Integer

@@ -17,7 +17,6 @@ Imports System.Security.Policy
 
 Partial Public Class StimulusWindow
     Inherits Window
-    'this part of the class handles the stimulus lists
 
     Public Sub RetrieveSessionTypeInfo()
         ' Each setting is read from the session types file row whose "Short Name" matches

@@ -232,7 +232,6 @@ Partial Public Class StimulusWindow
         End If
     End Sub
 
-    'Helper
     Sub SetupsDataSets()
         ' The path depends on SessionType, so it must be set before this runs.
         Call CSV.ReadCSVintoDataset(My.Application.AppDataPath & SessionType & "\" & My.Application.WordlistFile, My.Application.WordsDataSet, 0)
@@ -269,7 +268,6 @@ Partial Public Class StimulusWindow
         My.Application.CopyDataTableColumnsOnly(My.Application.WordsDataSet.Tables(0), SeedWordDataSetAll2.Tables(0))
         My.Application.CopyDataTableColumnsOnly(My.Application.WordsDataSet.Tables(0), SeedWordDataSetAll3.Tables(0))
     End Sub
-    'Helper
     Sub PopulateDataSets()
         Dim SortBackness As Boolean
         My.Application.GetFreqModeCompLevelNumbers(CurrentLevel, FrequencyLevelNo, ModeLevelNo, ComplexityLevelNo, StimuliLevelsDataSet)
@@ -307,7 +305,6 @@ Partial Public Class StimulusWindow
 
 
     End Sub
-    'Sub - Helper
     Public Sub RandomlySelectWordsForDataSet(ByVal Syllables As String, ByVal SimpleCompeting As String, ByRef SeedwordDSet As DataSet, ByRef WordList As DataSet, ByVal SortBackness As Boolean)
         Call ChooseWords(Syllables, SimpleCompeting, SeedwordDSet, WordList)
         'The seed word dataset is sorted, then selected for a condition
@@ -323,7 +320,6 @@ Partial Public Class StimulusWindow
     End Sub
 
 
-    'Sub - Helper
     Public Sub ExtractLengthandComplexity(ByVal LengthofTarget As String, ByVal ComplexityofTarget As String, ByVal Syllable As String, ByVal SimpleCompeting As String, ByVal ListofCategories As List(Of String), ByRef Matchfound As Boolean)
         ' Parameters are ByVal, so the split length and complexity never reach the caller; only
         ' Matchfound does, and an empty list leaves it False.
@@ -358,7 +354,6 @@ Partial Public Class StimulusWindow
     End Sub
 
 
-    'Sub - Helper
     Public Sub RandomlySelectWordsForDataSetRTypeonly(ByRef SeedwordDSet As DataSet, ByRef WordList As DataSet, ByVal SortBackness As Boolean)
         Call ChoosebyRTypeOnly(SeedwordDSet, WordList, True)
         'The seed word dataset is sorted, then selected for a condition
@@ -367,7 +362,6 @@ Partial Public Class StimulusWindow
         End If
     End Sub
 
-    'Sub - Helper
     Public Sub RandomlySelectWordsForDataSetRTypeonly_IncludeSyllables(ByRef SeedwordDSet As DataSet, ByRef WordList As DataSet, ByVal SortBackness As Boolean)
         ' Differs from RandomlySelectWordsForDataSetRTypeonly only in the False flag and the "All"
         ' condition.
