@@ -1,4 +1,3 @@
-Imports System.ComponentModel
 Imports System.Threading
 Imports System.Reflection
 Imports System.IO

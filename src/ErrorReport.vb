@@ -2,9 +2,6 @@ Option Explicit On
 
 Imports System.Windows
 
-Imports System
-Imports System.Security.Cryptography
-Imports System.IO
 
 
 Partial Public Class ErrorReport

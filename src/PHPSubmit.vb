@@ -1,7 +1,5 @@
 Imports System.Net
 Imports System.Text
-Imports System
-Imports System.Security.Cryptography
 Imports System.IO
 
 Public Class PHPSubmit

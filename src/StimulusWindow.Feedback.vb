@@ -1,11 +1,6 @@
 Imports System.Data
-Imports System.Data.OleDb
-Imports System.Windows.Threading
-Imports System.Windows.Interop
 Imports System.Windows
 Imports System.Windows.Media.Imaging
-Imports System.Drawing.Imaging
-Imports System.Drawing
 Imports System.Windows.Controls
 
 Partial Public Class StimulusWindow

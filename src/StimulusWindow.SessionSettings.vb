@@ -1,18 +1,5 @@
-Imports System.Data.OleDb
-Imports System.Threading
-Imports System.Threading.Timer
-Imports System.Runtime.Serialization.Formatters.Binary
-Imports System.Data.SqlClient
-Imports System.Windows.Threading
 Imports System.Windows
 Imports System.Windows.Media
-Imports System.IO.Ports
-Imports System.Media
-Imports System.Runtime.InteropServices
-Imports System.Windows.Automation.Peers
-Imports System.Windows.Controls.Primitives
-Imports System.Net.Sockets
-Imports System.Security.Policy
 
 
 Partial Public Class StimulusWindow

@@ -1,10 +1,6 @@
 Imports System.Data
 Imports System.IO.Directory
 Imports System.IO.Path
-Imports System.Windows.Threading
-Imports System.Windows.Media.Animation
-Imports System.Windows.Media.Effects
-Imports Microsoft.Win32
 
 Partial Public Class StimulusWindow
     Inherits System.Windows.Window

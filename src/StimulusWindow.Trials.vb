@@ -1,9 +1,5 @@
-Imports System.IO.Compression
-Imports System.Diagnostics
 Imports System.Windows
-Imports System.Windows.Threading
 Imports System.Windows.Media
-Imports System.Windows.Media.TextFormatting
 
 Partial Public Class StimulusWindow
     Inherits System.Windows.Window

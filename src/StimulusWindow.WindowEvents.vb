@@ -1,9 +1,5 @@
 Imports System.Windows
 Imports System.Windows.Input
-Imports System.Windows.Controls.Primitives
-Imports System.Windows.Media.Animation
-Imports System.ComponentModel
-Imports System.Windows.Forms
 
 Partial Public Class StimulusWindow
     Inherits System.Windows.Window

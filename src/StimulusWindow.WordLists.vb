@@ -1,11 +1,5 @@
-Imports System.ComponentModel
-Imports System.IO
-Imports System.IO.Compression
-Imports System.Net.Mail
 Imports System.Windows
 Imports System.Windows.Controls
-Imports System.Windows.Controls.Primitives
-Imports System.Windows.Threading
 
 Partial Public Class StimulusWindow
     Inherits System.Windows.Window

@@ -1,5 +1,3 @@
-Imports Challenge.CSV
-Imports System.IO.Compression
 Imports System.Windows
 
 Partial Public Class StimulusWindow

@@ -1,6 +1,4 @@
 Imports System.IO
-Imports System.Threading
-Imports System.Reflection
 Imports System.Windows
 
 #Region "Updater Code"
