@@ -116,11 +116,11 @@ Public Class AccuracyWindows
                     Dset.Tables(0).Rows.Add()
                     ' Values are stored as text with a "%" suffix. CalculateTotal strips the
                     ' suffix before summing.
-                    Dset.Tables(0).Rows(i).Item("Vocalic Front") = CStr(Acc_Vocalic_Front & "%")
-                    Dset.Tables(0).Rows(i).Item("Vocalic Back") = CStr(Acc_Vocalic_Back & "%")
-                    Dset.Tables(0).Rows(i).Item("Syllabic") = CStr(Acc_Vocalic_All & "%")
-                    Dset.Tables(0).Rows(i).Item("Consonantal Front") = CStr(Acc_consonantal_Front & "%")
-                    Dset.Tables(0).Rows(i).Item("Consonantal Back") = CStr(Acc_consonantal_Back & "%")
+                    Dset.Tables(0).Rows(i).Item("Vocalic Front") = Acc_Vocalic_Front & "%"
+                    Dset.Tables(0).Rows(i).Item("Vocalic Back") = Acc_Vocalic_Back & "%"
+                    Dset.Tables(0).Rows(i).Item("Syllabic") = Acc_Vocalic_All & "%"
+                    Dset.Tables(0).Rows(i).Item("Consonantal Front") = Acc_consonantal_Front & "%"
+                    Dset.Tables(0).Rows(i).Item("Consonantal Back") = Acc_consonantal_Back & "%"
                     Dset.Tables(0).Rows(i).Item("Date") = DateText
                     i += 1
                 End If
@@ -147,7 +147,7 @@ Public Class AccuracyWindows
                 ' RowCount was taken before the average row was added, so that row is not counted.
                 ' For example, 50% and 100% give 75%.
                 Total = Total / RowCount
-                DSet.Tables(0).Rows(TotalRowNumber).Item(ColNo) = CStr(Total & "%")
+                DSet.Tables(0).Rows(TotalRowNumber).Item(ColNo) = Total & "%"
             Next
         ElseIf RowCount = 0 Then
             ' This also removes the average row added above, leaving the grid empty behind the

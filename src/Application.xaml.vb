@@ -213,13 +213,13 @@ Class Application
         Try
             Dim info As New System.IO.DirectoryInfo(Folder)
             Dim Sec As System.Security.AccessControl.DirectorySecurity = info.GetAccessControl
-            Dim NAME As String = System.Environment.UserDomainName & "\" & System.Environment.UserName.ToString
+            Dim NAME As String = System.Environment.UserDomainName & "\" & System.Environment.UserName
             Sec.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(NAME, System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow))
             System.IO.Directory.SetAccessControl(Folder, Sec)
         Catch ex As Exception
 
             MsgBox("You are running " + My.Application.Info.ProductName + " under a user account with limited permissions.  For best performance, plase restart the application under a less restrictive user account or 'run this program as an Administrator.'", MsgBoxStyle.Information)
-            ErrorReport.GenerateReport(ex.Message.ToString, ex.ToString, ErrorReportSite, "")
+            ErrorReport.GenerateReport(ex.Message, ex.ToString, ErrorReportSite, "")
 
 
         End Try
@@ -230,7 +230,7 @@ Class Application
     ''' </summary>
     Private Sub Application_DispatcherUnhandledException(ByVal sender As Object, ByVal e As System.Windows.Threading.DispatcherUnhandledExceptionEventArgs) Handles Me.DispatcherUnhandledException
         Dim st As New StackTrace()
-        ErrorReport.GenerateReport(e.Exception.ToString, e.Exception.Message.ToString, ErrorReportSite, st.GetFrame(0).GetFileLineNumber())
+        ErrorReport.GenerateReport(e.Exception.ToString, e.Exception.Message, ErrorReportSite, st.GetFrame(0).GetFileLineNumber())
     End Sub
     Public Sub LoadDefaultSetup()
         CSV.ReadCSVintoDataset(DefaultFolder + WordlistFile, WordsDataSet, 0)
@@ -323,7 +323,7 @@ Class Application
                     Catch ex As Exception
                         ' After this message the End statement stops the process.
                         MsgBox("Error creating Appdata folder. Please restart the program.", MsgBoxStyle.Critical)
-                        ErrorReport.GenerateReport(ex.ToString, ex.Message.ToString, ErrorReportSite, "")
+                        ErrorReport.GenerateReport(ex.ToString, ex.Message, ErrorReportSite, "")
                         End
                     End Try
                 End If

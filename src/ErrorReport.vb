@@ -32,7 +32,7 @@ Partial Public Class ErrorReport
 
                 ' Builds a form body with two url-encoded fields, Program and Msg. Msg carries the
                 ' title, version, OS name and OS version ahead of the original message.
-                FullMessage = "Program=" + System.Net.WebUtility.UrlEncode(My.Application.Info.ProductName) + "&Msg=" + System.Net.WebUtility.UrlEncode(My.Application.Info.Title + " " + My.Application.Info.Version.ToString + " - " + My.Computer.Info.OSFullName.ToString + " - " + My.Computer.Info.OSVersion.ToString + " - " + FullMessage)
+                FullMessage = "Program=" + System.Net.WebUtility.UrlEncode(My.Application.Info.ProductName) + "&Msg=" + System.Net.WebUtility.UrlEncode(My.Application.Info.Title + " " + My.Application.Info.Version.ToString + " - " + My.Computer.Info.OSFullName + " - " + My.Computer.Info.OSVersion + " - " + FullMessage)
                 PHPSubmit.Submit(FullMessage, URL, ReturnMessage)
 
             Catch ex As Exception

@@ -103,7 +103,7 @@ Partial Public Class StimulusWindow
         ' here, so new entries are added after any it already holds.
         If ModelPrompt_Conditions <> Nothing Then
             For Each c As Char In ModelPrompt_Conditions
-                If CStr(c) = ";" Then
+                If c = ";" Then
                     Condition = ModelPrompt_Conditions.Substring(StartIndex, Counter - StartIndex)
                     ModelPromptConditions_List.Add(Condition)
                     StartIndex = Counter + 1 'should skip the ";"
@@ -127,7 +127,7 @@ Partial Public Class StimulusWindow
 
         OutputList.Clear()
         For Each c As Char In TextString
-            If CStr(c) = ";" Then
+            If c = ";" Then
                 DesignatedListIndex = TextString.Substring(StartIndex, Counter - StartIndex)
                 OutputList.Add(DesignatedListIndex.Trim)
                 StartIndex = Counter + 1 'should skip the ";"

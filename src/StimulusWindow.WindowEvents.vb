@@ -22,8 +22,8 @@ Partial Public Class StimulusWindow
 
         Dim ChangeFactor As Decimal = CDec((Me.ActualHeight) / (InitialHeight))
         If CDbl(ChangeFactor) > 0.5 Then
-            Dim TextBlockWordFontSize As Integer = CInt(New Decimal(60) * ChangeFactor)
-            Dim LabelAuxMSGFontSize As Integer = CInt(New Decimal(36) * ChangeFactor)
+            Dim TextBlockWordFontSize As Integer = CInt(60D * ChangeFactor)
+            Dim LabelAuxMSGFontSize As Integer = CInt(36D * ChangeFactor)
 
 
             TextBlock_Word.FontSize = TextBlockWordFontSize
@@ -33,7 +33,7 @@ Partial Public Class StimulusWindow
             Label_Aux_MSG.FontSize = 18
         End If
 
-        Image1.Height = CDbl((New Decimal(286)) * ChangeFactor)
+        Image1.Height = CDbl(286D * ChangeFactor)
         Dim TBCuePromptLocation As Thickness = New Thickness() ' position of cue prompt
         TBCuePromptLocation.Top = Image1.Height 'This is where the LBLCuePrompt gets placed
         TextBlock_Word.Margin = TBCuePromptLocation

@@ -75,7 +75,7 @@ Public Class Updater
                     Catch ex As Exception
                     End Try
                     Try
-                        My.Computer.FileSystem.CopyFile(My.Application.Info.DirectoryPath.ToString & UpdaterAppName, My.Application.AppDataPath & UpdaterAppName)  'Copies updater to appdatapath
+                        My.Computer.FileSystem.CopyFile(My.Application.Info.DirectoryPath & UpdaterAppName, My.Application.AppDataPath & UpdaterAppName)  'Copies updater to appdatapath
 
                         Dim newProcess As New Process
                         Dim newProcessInfo As New ProcessStartInfo(My.Application.AppDataPath & UpdaterAppName)
@@ -172,8 +172,8 @@ Public Class Updater
     Public Sub LoadVersionInfoIntoTable(VersionString As String)
         Dim CleanVersionString As String = ""
         For Each c As Char In VersionString
-            If CStr(c) <> "." Then
-                CleanVersionString &= CStr(c)
+            If c <> "." Then
+                CleanVersionString &= c
             End If
         Next
         UpdaterDataSet.Tables(0).Rows(0).Item(0) = CleanVersionString
