@@ -678,7 +678,7 @@ Partial Public Class StimulusWindow
             Dim rand As New Random()
 
             If KRFeedback = "FREQ" And KRFeedbackFreq <> -1 Then
-                Dim ranK_Freq_KRFeedback As Integer = StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1)("FREQ_KRFeedback")
+                Dim FreqKRFeedback As Integer = StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1)("FREQ_KRFeedback")
                 ' Trials already chosen for KP feedback are dropped here, so KR is not scheduled
                 ' on a KP trial. RandomizeKPFeedbacks has to run first for this to hold.
                 For Each NumVar As Integer In KPFeedbackList_Random
@@ -703,7 +703,7 @@ Partial Public Class StimulusWindow
                 ' Random removal leaves FREQ_KRFeedback trials. For example, 10 candidates minus
                 ' the tone trial with FREQ 3 gives 9 - 3 = 6 removals. With fewer candidates than
                 ' FREQ, nothing is removed.
-                KRFeedbackListRandomCount_Max = KRFeedbackList_Random.Count - ranK_Freq_KRFeedback
+                KRFeedbackListRandomCount_Max = KRFeedbackList_Random.Count - FreqKRFeedback
                 For i = 1 To KRFeedbackListRandomCount_Max
                     Dim z = rand.Next(0, KRFeedbackList_Random.Count)
                     KRFeedbackList_Random.RemoveAt(z)
@@ -711,7 +711,7 @@ Partial Public Class StimulusWindow
                 Next
 
             ElseIf KRFeedback = "FREQ" And KRFeedbackFreq = "-1" Then
-                Dim ranK_Freq_KRFeedback As Integer = StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1)("FREQ_KRFeedback")
+                Dim FreqKRFeedback As Integer = StimuliLevelsDataSet.Tables(0).Rows(CurrentLevel - 1)("FREQ_KRFeedback")
 
                 If Iteration > 0 Then
                     lookaheadthreshold = Iteration

@@ -21,7 +21,7 @@ Partial Public Class StimulusWindow
 
         ' One pass is enough: the rows are chosen by TargetComplexity alone, and a pass for each
         ' complexity would import them again.
-        For Each DVColumnName In ListofComplexities.Take(1)
+        For Each ListedComplexity In ListofComplexities.Take(1)
             For Each DVRow As DataRow In wordListFile_ProfileDataSet.Tables(0).Rows
                 ' Only rows whose complexity equals TargetComplexity reach DT2 and the category
                 ' list.
@@ -34,8 +34,8 @@ Partial Public Class StimulusWindow
                     'Adds list of unique categories if they are present in the target complexity lists 
                     If ListofCategories.Count > 0 Then
 
-                        For Each ListofCataegoriesColumnName In ListofCategories
-                            If ListofCataegoriesColumnName = DVRow(My.Application.ColCategory) Then
+                        For Each ListedCategory In ListofCategories
+                            If ListedCategory = DVRow(My.Application.ColCategory) Then
 
                                 AddTheRow = True
                             End If
@@ -64,11 +64,11 @@ Partial Public Class StimulusWindow
         '1. Check complexities
         Dim ComplexityNo As Integer = 0
 
-        For Each ListofComplexitiesColumnName In ListofComplexities
+        For Each ListedComplexity In ListofComplexities
 
             ComplexityNo = 0
             For Each DVRow As DataRow In DT1.Rows
-                If ListofComplexitiesColumnName = DVRow.Item(My.Application.ColComplexity) Then
+                If ListedComplexity = DVRow.Item(My.Application.ColComplexity) Then
                     ComplexityNo = ComplexityNo + 1
                     Exit For
                 End If
@@ -86,13 +86,13 @@ Partial Public Class StimulusWindow
 
         Dim CategoryNo As Integer = 0
 
-        For Each ListofCategoriesColumnName In ListofCategories
+        For Each ListedCategory In ListofCategories
 
             For Each DVRow As DataRow In DT1.Rows
 
-                If ListofCategoriesColumnName = DVRow.Item(My.Application.ColCategory) Then
+                If ListedCategory = DVRow.Item(My.Application.ColCategory) Then
 
-                    If ListofCategoriesColumnName = DVRow.Item(My.Application.ColCategory) Then
+                    If ListedCategory = DVRow.Item(My.Application.ColCategory) Then
                         CategoryNo = CategoryNo + 1
                         Exit For
                     End If
@@ -140,8 +140,8 @@ Partial Public Class StimulusWindow
                     'check the list of these values if that value already exists
                     Dim AddTheComplexityTF As Boolean = False
 
-                    For Each ListofComplexitiesColumnName In ListofComplexities
-                        If ListofComplexitiesColumnName = DVRow.Item(My.Application.ColComplexity) Then
+                    For Each ListedComplexity In ListofComplexities
+                        If ListedComplexity = DVRow.Item(My.Application.ColComplexity) Then
                             AddTheComplexityTF = True
                             Exit For
                         End If
@@ -184,8 +184,8 @@ Partial Public Class StimulusWindow
             LastTarget = DVRow.Item("Target").ToString
             ItemExists = False
             If listofTargets.Count > 0 Then
-                For Each listoftargetcolumnname In listofTargets
-                    If LastTarget = listoftargetcolumnname Then
+                For Each ListedTarget In listofTargets
+                    If LastTarget = ListedTarget Then
                         ItemExists = True
                         Exit For
                     End If
@@ -198,7 +198,7 @@ Partial Public Class StimulusWindow
 
         Dim i As Integer = 0
 
-        For Each listoftargetcolumnname In listofTargets
+        For Each ListedTarget In listofTargets
 
             Dim NumberofItems = 0
 
@@ -213,7 +213,7 @@ Partial Public Class StimulusWindow
                 ' each pass scans the table once from the top; rows are read through RowNo, not
                 ' DVRow.
                 For Each DVRow As DataRow In DT1.Rows
-                    If DT1.Rows(RowNo).Item("Target").ToString = listoftargetcolumnname Then
+                    If DT1.Rows(RowNo).Item("Target").ToString = ListedTarget Then
 
                         'add the row observed to the end of the table
                         Dim ColumnNo = 0
