@@ -91,12 +91,10 @@ Partial Public Class StimulusWindow
             For Each DVRow As DataRow In DT1.Rows
 
                 If ListedCategory = DVRow.Item(My.Application.ColCategory) Then
-
-                    If ListedCategory = DVRow.Item(My.Application.ColCategory) Then
-                        CategoryNo = CategoryNo + 1
-                        Exit For
-                    End If
+                    CategoryNo = CategoryNo + 1
+                    Exit For
                 End If
+
 
             Next
 
