@@ -502,7 +502,6 @@ Class Application
         ' (Word, Target), with Word kept and Target "". Every column comes back as String.
         Dim TempDSet As New DataSet()
         CreateDataTable(TempDSet)
-
         ' The temp table takes CopyTo's own columns so the positional copy below lines up.
         CopyDataTableColumnsOnly(CopyTo.Tables(0), TempDSet.Tables(0))
 

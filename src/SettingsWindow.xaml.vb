@@ -188,7 +188,6 @@ Public Class SettingsWindow
         If (FolderB.ShowDialog() = System.Windows.Forms.DialogResult.OK) Then
             ' A separator is appended, so C:\Data is stored as C:\Data\.
             TxtBoxSaveFolder.Text = FolderB.SelectedPath & "\"
-
         End If
 
     End Sub

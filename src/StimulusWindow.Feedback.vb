@@ -697,7 +697,6 @@ Partial Public Class StimulusWindow
                     PureToneIteration = lookaheadthreshold + PureToneTrial - 1
                     If KRFeedbackList_Random.Contains(PureToneIteration) Then
                         KRFeedbackList_Random.Remove(PureToneIteration)
-
                     End If
                 End If
                 ' Random removal leaves FREQ_KRFeedback trials. For example, 10 candidates minus

@@ -325,7 +325,6 @@ Partial Public Class StimulusWindow
     Public Sub OutputCurrentSession()
         Dim Output As String = Application.ProfilesFolder & ProfileName & "\" & SessionType & " "
 
-
         Output = Output & " - " & CurrentDateTimeFile
         CSV.DataTable2CSV(Application.OutputDataSet.Tables.Item(0), Output)
 

@@ -126,7 +126,6 @@ Partial Public Class StimulusWindow
         'AddRows
         Dim index As Integer = rdm.Next(0, KRFeedbackList_Random.Count)
         SelfEvalPromptList.Add(KRFeedbackList_Random.Item(index))
-
     End Sub
     Public Sub RandomizePuretone()
         If PureToneTrial <> 0 Then

@@ -25,7 +25,6 @@ Partial Public Class StimulusWindow
             Dim TextBlockWordFontSize As Integer = CInt(60D * ChangeFactor)
             Dim LabelAuxMSGFontSize As Integer = CInt(36D * ChangeFactor)
 
-
             TextBlock_Word.FontSize = TextBlockWordFontSize
             Label_Aux_MSG.FontSize = LabelAuxMSGFontSize
         Else

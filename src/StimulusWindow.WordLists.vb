@@ -95,7 +95,6 @@ Partial Public Class StimulusWindow
                     Exit For
                 End If
 
-
             Next
 
         Next
@@ -173,7 +172,6 @@ Partial Public Class StimulusWindow
 
         My.Application.CopyDataTableColumnsOnly(DT1, DT_Stimulus_Repeats)
         Dim listofTargets As New List(Of String)
-
         Dim LastTarget As String
         Dim ItemExists As Boolean = False
         ' Collects distinct targets in order of first appearance; the output groups every copy of
